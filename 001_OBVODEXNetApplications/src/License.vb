@@ -45,3 +45,6 @@ Public Enum WaitDialogType
     LaunchingIntellect
     LaunchingEM
 End Enum
+Public Enum ImageSequenceTypeEnum
+    auto
+End Enum

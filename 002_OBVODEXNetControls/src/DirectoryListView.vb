@@ -107,8 +107,8 @@ Public Class DirectoryListView
       If Not ShImageList.Initialized Then ShImageList.Initialize()
       ' Reading Handle creates the native window inside the constructor. The shell image lists
       ' are attached to that handle, not through the managed image list properties.
-      ShImageList.SetLVImageList(Me.Handle, SHGFI_SizeEnum.LargeIcon)
-      ShImageList.SetLVImageList(Me.Handle, SHGFI_SizeEnum.SmallIcon)
+      ShImageList.SetLVImageList(Me.Handle, SHGFI_SizeEnum.SHGFI_LARGEICON)
+      ShImageList.SetLVImageList(Me.Handle, SHGFI_SizeEnum.SHGFI_SMALLICON)
 
       _currentDirectory = String.Empty
       COL_0_BACKCOLOR = Color.FromArgb(247, 247, 247)
