@@ -1,0 +1,7 @@
+#!/bin/sh
+# Builds the stand-ins for Windows' DLLs (see winapi.c) into this folder.
+set -e
+cd "$(dirname "$0")"
+for dll in shell32 user32 kernel32 comctl32; do
+    gcc -shared -fPIC -O2 -Wall -o "lib$dll.so" winapi.c -ldl
+done
