@@ -100,6 +100,9 @@ Public Class DirectoryListView
       ' Polling interval in milliseconds for WaitOnFileSystemIdle. The timer starts only when a
       ' change arrives.
       fileSystemTimer = New System.Timers.Timer(50)
+      ' Their events refresh the items, so they are raised on the control's own thread.
+      watcher.SynchronizingObject = Me
+      fileSystemTimer.SynchronizingObject = Me
 
       ' Shows all files until FileTypes is set.
       _fileTypes.Add("*.*")

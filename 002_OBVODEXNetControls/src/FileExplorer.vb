@@ -338,7 +338,7 @@ Public Class FileExplorer
         ViewChanged(sender, args)
     End Sub
 
-    Private Sub cbFileTypes_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub cbFileTypes_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbFileTypes.SelectionChangeCommitted
         Me.CurrentFileTypeIndex = Me.cbFileTypes.SelectedIndex
     End Sub
 
