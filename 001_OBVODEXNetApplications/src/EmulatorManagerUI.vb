@@ -50,7 +50,7 @@ Public Class EmulatorManagerUI
     Private imagesData As ImageSequenceData
     Private autoSelectVersion As Boolean = True
     Private updatingUI As Boolean = True
-    Private showResults As Boolean = False
+    Private showResults As Boolean = True
 
     'Paths
     Private pathProjectDirectory As String
@@ -154,7 +154,6 @@ Public Class EmulatorManagerUI
         pbRecycle.AllowDrop = True
 
         sbBottom.BackColor = Color.FromArgb(255, 0, 0)
-        sbBottom.ForeColor = Color.FromArgb(255, 0, 0)
 
         With tt1
             .SetToolTip(pbRecycle, "Drag and drop files here to remove them from the project")
