@@ -1,3 +1,7 @@
+' The tests share the registry, EmulatorManager's shared lists and Windows Forms, so they run one
+' at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' A fresh folder under the temp path, deleted with everything in it on Dispose.
 ''' </summary>
