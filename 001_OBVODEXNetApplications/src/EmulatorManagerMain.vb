@@ -285,7 +285,12 @@ Module EmulatorManagerMain
     End Sub
 
     Private Sub CloseWaitDialog()
-        If Not wd Is Nothing Then wd.Close()
+        ' The dialog belongs to ShowWaitDialog's thread, which may not have made its window yet, so
+        ' this waits for the window and closes it on that thread.
+        While wd Is Nothing OrElse Not wd.IsHandleCreated
+            Thread.Sleep(10)
+        End While
+        wd.Invoke(New MethodInvoker(AddressOf wd.Close))
     End Sub
 
 End Module
