@@ -5,3 +5,5 @@ cd "$(dirname "$0")"
 for dll in shell32 user32 kernel32 comctl32; do
     gcc -shared -fPIC -O2 -Wall -o "lib$dll.so" winapi.c -ldl
 done
+# BitmapCursor imports "USER32.DLL"; Mono looks for that spelling as libUSER32.DLL.so.
+ln -sf libuser32.so libUSER32.DLL.so

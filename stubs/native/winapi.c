@@ -4,10 +4,11 @@
  * file into libshell32.so, libuser32.so, libkernel32.so and libcomctl32.so, which Mono finds for
  * DllImport("shell32.dll") and the rest in the assembly's folder or on LD_LIBRARY_PATH.
  * Strings arrive as UTF-8. Icons are GDI+ bitmaps made through libgdiplus, which is what Mono's
- * Icon.FromHandle takes as an icon handle.
+ * Icon.FromHandle takes as an icon handle; cursors are X cursors, which is what Mono's Cursor takes.
  */
 #include <dlfcn.h>
 #include <stdint.h>
+#include <stdlib.h>
 #include <string.h>
 #include <sys/stat.h>
 
@@ -33,12 +34,23 @@ typedef struct {
     void *hbmColor;
 } ICONINFO;
 
+static void *symbol(const char *library, void **handle, const char *name)
+{
+    if (!*handle)
+        *handle = dlopen(library, RTLD_LAZY);
+    return *handle ? dlsym(*handle, name) : NULL;
+}
+
 static void *gdiplus(const char *name)
 {
     static void *lib;
-    if (!lib)
-        lib = dlopen("libgdiplus.so.0", RTLD_LAZY);
-    return lib ? dlsym(lib, name) : NULL;
+    return symbol("libgdiplus.so.0", &lib, name);
+}
+
+static void *x11(const char *name)
+{
+    static void *lib;
+    return symbol("libX11.so.6", &lib, name);
 }
 
 /* A blank size x size icon. GDI+ is started here when the program has not started it yet. */
@@ -73,19 +85,76 @@ intptr_t SHGetFileInfo(const char *path, int attributes, SHFILEINFO *info, int s
     return 0;
 }
 
-/* The cursor is a copy of the colour bitmap, which DestroyIcon disposes like an icon. */
+/* Cursors live on this library's own connection to the X display, which stays open. */
+static void *display;
+static unsigned long cursors[64];
+
+/* A two-colour X cursor made from the colour bitmap (a GDI+ bitmap handle, as Mono's GetHbitmap
+   gives): opaque pixels are shown, dark ones black and light ones white. */
 void *CreateIconIndirect(ICONINFO *info)
 {
-    int (*clone)(void *, void **) = gdiplus("GdipCloneImage");
-    void *copy = NULL;
-    if (clone && info->hbmColor)
-        clone(info->hbmColor, &copy);
-    return copy;
+    int (*width_of)(void *, unsigned *) = gdiplus("GdipGetImageWidth");
+    int (*height_of)(void *, unsigned *) = gdiplus("GdipGetImageHeight");
+    int (*pixel)(void *, int, int, unsigned *) = gdiplus("GdipBitmapGetPixel");
+    void *(*open_display)(const char *) = x11("XOpenDisplay");
+    unsigned long (*root)(void *) = x11("XDefaultRootWindow");
+    unsigned long (*bitmap)(void *, unsigned long, const char *, unsigned, unsigned) = x11("XCreateBitmapFromData");
+    unsigned long (*cursor)(void *, unsigned long, unsigned long, void *, void *, unsigned, unsigned) = x11("XCreatePixmapCursor");
+    int (*free_pixmap)(void *, unsigned long) = x11("XFreePixmap");
+    int (*flush)(void *) = x11("XFlush");
+    struct { unsigned long pixel; unsigned short red, green, blue; char flags, pad; } black = { 0, 0, 0, 0, 7, 0 },
+        white = { 0, 0xFFFF, 0xFFFF, 0xFFFF, 7, 0 };
+    unsigned width = 0, height = 0, argb, x, y, i;
+    unsigned long source, mask, made = 0;
+    char *dark, *opaque;
+
+    if (!width_of || !height_of || !pixel || !open_display || !cursor || !info->hbmColor)
+        return NULL;
+    if (!display && !(display = open_display(NULL)))
+        return NULL;
+    width_of(info->hbmColor, &width);
+    height_of(info->hbmColor, &height);
+    dark = calloc((width + 7) / 8 * height, 1);
+    opaque = calloc((width + 7) / 8 * height, 1);
+    for (y = 0; y < height; y++)
+        for (x = 0; x < width; x++) {
+            unsigned bit = y * ((width + 7) / 8) * 8 + x;
+            pixel(info->hbmColor, x, y, &argb);
+            if ((argb >> 24) >= 0x80)
+                opaque[bit / 8] |= 1 << (bit % 8);
+            if (((argb >> 16 & 0xFF) + (argb >> 8 & 0xFF) + (argb & 0xFF)) < 3 * 0x80)
+                dark[bit / 8] |= 1 << (bit % 8);
+        }
+    source = bitmap(display, root(display), dark, width, height);
+    mask = bitmap(display, root(display), opaque, width, height);
+    made = cursor(display, source, mask, &black, &white, info->xHotspot, info->yHotspot);
+    free_pixmap(display, source);
+    free_pixmap(display, mask);
+    flush(display);
+    free(dark);
+    free(opaque);
+    for (i = 0; i < sizeof cursors / sizeof cursors[0]; i++)
+        if (!cursors[i]) {
+            cursors[i] = made;
+            break;
+        }
+    return (void *)made;
 }
 
+/* Frees a cursor that CreateIconIndirect made, or disposes an icon that SHGetFileInfo made. */
 int DestroyIcon(void *icon)
 {
     int (*dispose)(void *) = gdiplus("GdipDisposeImage");
+    int (*free_cursor)(void *, unsigned long) = x11("XFreeCursor");
+    int (*flush)(void *) = x11("XFlush");
+    unsigned i;
+    for (i = 0; icon && i < sizeof cursors / sizeof cursors[0]; i++)
+        if (cursors[i] == (unsigned long)icon) {
+            cursors[i] = 0;
+            free_cursor(display, (unsigned long)icon);
+            flush(display);
+            return 1;
+        }
     return icon && dispose && dispose(icon) == 0;
 }
 
