@@ -1,6 +1,3 @@
-Imports ZipFile = ICSharpCode.SharpZipLib.Zip.ZipFile
-Imports ZipEntry = ICSharpCode.SharpZipLib.Zip.ZipEntry
-
 ''' <summary>
 ''' Runs the program as a user does, with its switches, and waits for it to end by itself.
 ''' </summary>
@@ -18,19 +15,13 @@ Public Class CommandLineTests
         End Using
     End Sub
 
-    Private Shared Function EntryNames(ByVal archive As String) As String()
-        Using zip As New ZipFile(archive)
-            Return zip.Cast(Of ZipEntry)().Select(Function(e) e.Name).OrderBy(Function(n) n).ToArray()
-        End Using
-    End Function
-
     <Fact>
     Public Sub PacksAFolderBesideIt()
         Using dir As New TempFolder
             dir.Add("my pack/a.bmp")
             dir.Add("my pack/sub dir/b.bmp")
             RunProgram("-z", IO.Path.Combine(dir.Path, "my pack"))
-            Assert.Equal(New String() {"my pack/a.bmp", "my pack/sub dir/b.bmp"}, EntryNames(IO.Path.Combine(dir.Path, "my pack.dvtzip")))
+            Assert.Equal(New String() {"my pack/a.bmp", "my pack/sub dir/b.bmp"}, FastZipTests.EntryNames(IO.Path.Combine(dir.Path, "my pack.dvtzip")))
         End Using
     End Sub
 
@@ -53,7 +44,7 @@ Public Class CommandLineTests
             Dim extra As String = dir.Add("extra file.jpg")
             RunProgram("-z", IO.Path.Combine(dir.Path, "my pack"))
             RunProgram("-a", extra, IO.Path.Combine(dir.Path, "my pack.dvtzip"))
-            Assert.Equal(New String() {"extra file.jpg", "my pack/a.bmp"}, EntryNames(IO.Path.Combine(dir.Path, "my pack.dvtzip")))
+            Assert.Equal(New String() {"extra file.jpg", "my pack/a.bmp"}, FastZipTests.EntryNames(IO.Path.Combine(dir.Path, "my pack.dvtzip")))
         End Using
     End Sub
 

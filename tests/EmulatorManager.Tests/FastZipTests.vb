@@ -5,7 +5,7 @@ Imports OBVODEX.Net.Utils.ObvodexZip.Zip
 
 Public Class FastZipTests
 
-    Private Shared Function EntryNames(ByVal archive As String) As String()
+    Friend Shared Function EntryNames(ByVal archive As String) As String()
         Using zip As New ZipFile(archive)
             Return zip.Cast(Of ZipEntry)().Select(Function(e) e.Name).OrderBy(Function(n) n).ToArray()
         End Using
