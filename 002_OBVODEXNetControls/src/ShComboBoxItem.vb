@@ -4,9 +4,9 @@
 ''' </summary>
 Public Class ShComboBoxItem
 
-    Private _text As String
-    Private _imageIndex As Integer
-    Private _offset As Integer
+    Private ReadOnly _text As String
+    Private ReadOnly _imageIndex As Integer
+    Private ReadOnly _offset As Integer
 
     Public Sub New()
         Me.New(String.Empty, -1)
@@ -15,37 +15,27 @@ Public Class ShComboBoxItem
     Public Sub New(ByVal text As String, ByVal imageIndex As Integer)
         _text = text
         _imageIndex = imageIndex
-        _offset = 0
     End Sub
 
-    Public Property Text() As String
+    Public ReadOnly Property Text() As String
         Get
             Return _text
         End Get
-        Set(ByVal Value As String)
-            _text = Value
-        End Set
     End Property
 
-    Public Property ImageIndex() As Integer
+    Public ReadOnly Property ImageIndex() As Integer
         Get
             Return _imageIndex
         End Get
-        Set(ByVal Value As Integer)
-            _imageIndex = Value
-        End Set
     End Property
 
     ''' <summary>
     ''' Indent in pixels from the left of the entry's bounds.
     ''' </summary>
-    Public Property Offset() As Integer
+    Public ReadOnly Property Offset() As Integer
         Get
             Return _offset
         End Get
-        Set(ByVal Value As Integer)
-            _offset = Value
-        End Set
     End Property
 
     ''' <summary>
