@@ -2,7 +2,7 @@
  * Stand-in for the few functions of Windows' shell32, user32, kernel32 and comctl32 that the
  * Emulator Manager reaches under Mono, which cannot load those DLLs. build.sh compiles this one
  * file into libshell32.so, libuser32.so, libkernel32.so and libcomctl32.so, which Mono finds for
- * DllImport("shell32.dll") and the rest in the assembly's folder or on LD_LIBRARY_PATH.
+ * DllImport("shell32.dll") and the rest on LD_LIBRARY_PATH (kernel32 preloaded: see run).
  * Strings arrive as UTF-8. Icons are GDI+ bitmaps made through libgdiplus, which is what Mono's
  * Icon.FromHandle takes as an icon handle; cursors are X cursors, which is what Mono's Cursor takes.
  */
