@@ -4,7 +4,7 @@ Imports OBVODEX.Net.Utils.ObvodexZip.Zip
 
 Public Class EmulatorManagerTests
 
-    Private Shared Function SystemFileText(ByVal softwareVersion As String) As String
+    Friend Shared Function SystemFileText(ByVal softwareVersion As String) As String
         Return String.Join(vbCrLf, New String() {
             "/---SYSTEM PARAMETERS---",
             "Software Version = 0x" & softwareVersion & " (Build 12)",

@@ -1,0 +1,39 @@
+Imports OBVODEX.Net.Applications
+Imports OBVODEX.Net.Controls
+
+Public Class EmulatorManagerUITests
+
+    ''' <summary>
+    ''' Opens the window as "-e FILE" does on a system file beside an image, and lets its timer load
+    ''' the project and its splash screen close.
+    ''' </summary>
+    <Fact>
+    Public Sub OpensOnASystemFileWithItsRowTheInstalledVersionAndItsFolder()
+        Using install As New StandInInstall, dir As New TempFolder
+            install.Register("intellect window")
+            Dim sys As String = dir.Add("camera.dvtisys", EmulatorManagerTests.SystemFileText("02050012"))
+            Using bmp As New Bitmap(8, 6)
+                bmp.Save(IO.Path.Combine(dir.Path, "photo.bmp"))
+            End Using
+            Using form As New EmulatorManagerUI(EMAction.OpenEM, sys)
+                form.Show()
+                Dim row As ListView = CType(form.Controls.Find("lvSystemFile", True).Single(), ListView)
+                Dim limit As Date = Date.Now.AddSeconds(10)
+                While (row.Items.Count = 0 OrElse Application.OpenForms.Count > 1) AndAlso Date.Now < limit
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(20)
+                End While
+
+                Assert.Equal(New String() {"camera.dvtisys", "Intellect 2.5.12", "OBVODEX1000"},
+                             row.Items.Cast(Of ListViewItem)().Single().SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(s) s.Text).ToArray())
+                Dim versions As ComboBox = CType(form.Controls.Find("shcbInstalledVersions", True).Single(), ComboBox)
+                Dim version As String = FileVersionInfo.GetVersionInfo(install.IntellectPath).ProductVersion
+                Assert.Contains(version, versions.Items.Cast(Of ShComboBoxItem)().Select(Function(i) i.Text))
+                Assert.Equal(version, CType(versions.SelectedItem, ShComboBoxItem).Text)
+                Assert.Equal(dir.Path, CType(form.Controls.Find("FileExplorer1", True).Single(), FileExplorer).Directory)
+                form.Close()
+            End Using
+        End Using
+    End Sub
+
+End Class
