@@ -30,7 +30,7 @@ Public Class EmulatorManagerTests
         Return paths.Cast(Of String)().OrderBy(Function(p) p).ToArray()
     End Function
 
-    Private Shared Function AddImage(ByVal dir As TempFolder, ByVal relativePath As String) As String
+    Friend Shared Function AddImage(ByVal dir As TempFolder, ByVal relativePath As String) As String
         Dim path As String = dir.Add(relativePath)
         Using bmp As New Bitmap(8, 6)
             bmp.Save(path, If(path.EndsWith(".jpg"), Imaging.ImageFormat.Jpeg, Imaging.ImageFormat.Bmp))

@@ -12,9 +12,7 @@ Public Class EmulatorManagerUITests
         Using install As New StandInInstall, dir As New TempFolder
             install.Register("intellect window")
             Dim sys As String = dir.Add("camera.dvtisys", EmulatorManagerTests.SystemFileText("02050012"))
-            Using bmp As New Bitmap(8, 6)
-                bmp.Save(IO.Path.Combine(dir.Path, "photo.bmp"))
-            End Using
+            EmulatorManagerTests.AddImage(dir, "photo.bmp")
             Using form As New EmulatorManagerUI(EMAction.OpenEM, sys)
                 form.Show()
                 Dim row As ListView = CType(form.Controls.Find("lvSystemFile", True).Single(), ListView)
