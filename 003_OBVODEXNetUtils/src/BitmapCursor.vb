@@ -23,6 +23,9 @@ Public Class BitmapCursor
     <DllImport("USER32.DLL")> _
     Public Shared Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
     End Function
+    <DllImport("GDI32.DLL")> _
+    Public Shared Function DeleteObject(ByVal hObject As IntPtr) As Boolean
+    End Function
 
     Private info As ICONINFO
     Private _cursor As Windows.Forms.Cursor = Nothing
@@ -42,7 +45,12 @@ Public Class BitmapCursor
         ' Mask and color come from separate GetHbitmap calls on the same image.
         info.hbmMask = bmpClone.GetHbitmap
         info.hbmColor = bmpClone.GetHbitmap
+        gr.Dispose()
+        bmpClone.Dispose()
         Create()
+        ' CreateIconIndirect copies both bitmaps into the cursor, so they are deleted here.
+        BitmapCursor.DeleteObject(info.hbmMask)
+        BitmapCursor.DeleteObject(info.hbmColor)
     End Sub
     Private Sub Create()
         ' The handle is kept so that Dispose can pass it to DestroyIcon.

@@ -32,6 +32,8 @@ Public Class ShellFileIcon
 		Dim Flags As Integer = SHGFI_ICON Or SHGFI_SMALLICON
 
 		SHGetFileInfo(fName, SHGFI_FILE_ATTRIBUTE_NORMAL, FI, Marshal.SizeOf(FI), Flags)
+		' A path that cannot be read gets the icon of its file type, found by its name alone.
+		If FI.hIcon = IntPtr.Zero Then SHGetFileInfo(fName, SHGFI_FILE_ATTRIBUTE_NORMAL, FI, Marshal.SizeOf(FI), Flags Or SHGFI_USEFILEATTRIBUTES)
 		mIcon = CType(Icon.FromHandle(FI.hIcon).Clone, Icon)
 		DestroyIcon(FI.hIcon)
 
@@ -44,6 +46,7 @@ Public Class ShellFileIcon
 		' No size flag gives a large icon, since SHGFI_LARGEICON is 0.
 		Dim Flags As Integer = SHGFI_ICON
 		SHGetFileInfo(fName, SHGFI_FILE_ATTRIBUTE_NORMAL, FI, Marshal.SizeOf(FI), Flags)
+		If FI.hIcon = IntPtr.Zero Then SHGetFileInfo(fName, SHGFI_FILE_ATTRIBUTE_NORMAL, FI, Marshal.SizeOf(FI), Flags Or SHGFI_USEFILEATTRIBUTES)
 		mIcon = CType(Icon.FromHandle(FI.hIcon).Clone, Icon)
 		DestroyFileIcon(FI.hIcon)
 		Return mIcon

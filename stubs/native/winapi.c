@@ -1,8 +1,9 @@
 /*
- * Stand-in for the few functions of Windows' shell32, user32, kernel32 and comctl32 that the
- * Emulator Manager reaches under Mono, which cannot load those DLLs. build.sh compiles this one
- * file into libshell32.so, libuser32.so, libkernel32.so and libcomctl32.so, which Mono finds for
- * DllImport("shell32.dll") and the rest on LD_LIBRARY_PATH (kernel32 preloaded: see run).
+ * Stand-in for the few functions of Windows' shell32, user32, kernel32, comctl32 and gdi32 that
+ * the Emulator Manager reaches under Mono, which cannot load those DLLs. build.sh compiles this one
+ * file into libshell32.so, libuser32.so, libkernel32.so, libcomctl32.so and libgdi32.so, which
+ * Mono finds for DllImport("shell32.dll") and the rest on LD_LIBRARY_PATH (kernel32 preloaded: see
+ * run).
  * Strings arrive as UTF-8. Icons are GDI+ bitmaps made through libgdiplus, which is what Mono's
  * Icon.FromHandle takes as an icon handle; cursors are X cursors, which is what Mono's Cursor takes.
  */
@@ -13,6 +14,7 @@
 #include <sys/stat.h>
 
 #define SHGFI_SMALLICON 0x1
+#define SHGFI_USEFILEATTRIBUTES 0x10
 #define SHGFI_ICON 0x100
 #define SHGFI_SYSICONINDEX 0x4000
 #define PIXEL_FORMAT_32BPP_ARGB 0x26200A
@@ -71,10 +73,14 @@ static void *blank_icon(int size)
 }
 
 /* There is no shell image list here: with SHGFI_SYSICONINDEX no handle and index 0 come back.
-   With SHGFI_ICON a blank icon of 16 or 32 pixels comes back. */
+   With SHGFI_ICON a blank icon of 16 or 32 pixels comes back. As on Windows, a path that does not
+   exist fails unless SHGFI_USEFILEATTRIBUTES says to go by its name alone. */
 intptr_t SHGetFileInfo(const char *path, int attributes, SHFILEINFO *info, int size, int flags)
 {
-    (void)path; (void)attributes; (void)size;
+    struct stat st;
+    (void)attributes; (void)size;
+    if (!(flags & SHGFI_USEFILEATTRIBUTES) && (!path || stat(path, &st) != 0))
+        return 0;
     info->iIcon = 0;
     if (flags & SHGFI_SYSICONINDEX)
         return 0;
@@ -141,10 +147,16 @@ void *CreateIconIndirect(ICONINFO *info)
     return (void *)made;
 }
 
+/* Deletes a bitmap from GetHbitmap, which under Mono is a GDI+ bitmap of its own. */
+int DeleteObject(void *object)
+{
+    int (*dispose)(void *) = gdiplus("GdipDisposeImage");
+    return object && dispose && dispose(object) == 0;
+}
+
 /* Frees a cursor that CreateIconIndirect made, or disposes an icon that SHGetFileInfo made. */
 int DestroyIcon(void *icon)
 {
-    int (*dispose)(void *) = gdiplus("GdipDisposeImage");
     int (*free_cursor)(void *, unsigned long) = x11("XFreeCursor");
     int (*flush)(void *) = x11("XFlush");
     unsigned i;
@@ -155,7 +167,7 @@ int DestroyIcon(void *icon)
             flush(display);
             return 1;
         }
-    return icon && dispose && dispose(icon) == 0;
+    return DeleteObject(icon);
 }
 
 intptr_t SendMessage(void *window, int message, intptr_t wParam, intptr_t lParam)
