@@ -32,15 +32,16 @@ Public Class EmulatorLauncher
     Private ports As ArrayList  ' Holder of the port assigned to each window
     ''' <summary>
     ''' Shared, so every launcher in the process sees the same port reservations. An entry is added
-    ''' when Intellect starts against that port and removed when that Intellect process exits.
+    ''' when Intellect starts against that port and removed when that Intellect process exits, on
+    ''' another thread, so the list is a synchronized one.
     ''' </summary>
-    Private Shared emulatorPorts As New ArrayList
+    Private Shared emulatorPorts As ArrayList = ArrayList.Synchronized(New ArrayList)
 
     ''' <summary>
-    ''' Written by StartEmulator and read by CloseUnmanagedEmulator. Shared, so a later
-    ''' StartEmulator on any launcher replaces it.
+    ''' Written by StartEmulator and read by CloseUnmanagedEmulator, so each launcher closes its
+    ''' own emulator.
     ''' </summary>
-    Private Shared pidUnmanaged As Long
+    Private pidUnmanaged As Long
 
     ' Local constants
     Const WM_EMULATOR_MESSAGE As Integer = &H8200
@@ -64,11 +65,11 @@ Public Class EmulatorLauncher
     Private WithEvents procSendSys As Process
     Private WithEvents procIntellect As Process
 
-    Private Declare Function GetClassName Lib "user32" Alias "GetClassNameA" (ByVal hWnd As IntPtr, <MarshalAs(UnmanagedType.LPStr)> ByVal lpClassName As System.Text.StringBuilder, ByVal maxCount As Long) As Integer
+    Private Declare Function GetClassName Lib "user32" Alias "GetClassNameA" (ByVal hWnd As IntPtr, <MarshalAs(UnmanagedType.LPStr)> ByVal lpClassName As System.Text.StringBuilder, ByVal maxCount As Integer) As Integer
 
     Private Declare Function EnumWindows Lib "user32" (ByVal x As CallBack, ByVal y As IntPtr) As Integer
 
-    Private Declare Function GetWindowThreadProcessId Lib "user32" (ByVal hWnd As IntPtr, ByRef lpdwProcessID As Long) As Long
+    Private Declare Function GetWindowThreadProcessId Lib "user32" (ByVal hWnd As IntPtr, ByRef lpdwProcessID As Integer) As Integer
 
     Private Delegate Function CallBack(ByVal hwnd As IntPtr, ByVal lParam As IntPtr) As Boolean
 
@@ -80,11 +81,11 @@ Public Class EmulatorLauncher
                 ByVal uTimeout As Integer, _
                 ByRef lpdwResult As Long) As IntPtr ' SendMessageTimeout
 
-    Private Declare Function OpenProcess Lib "kernel32" (ByVal dwDesiredAccess As Long, ByVal bInheritHandle As Boolean, ByVal dwProcessID As Long) As Long ' OpenProcess
+    Private Declare Function OpenProcess Lib "kernel32" (ByVal dwDesiredAccess As Integer, ByVal bInheritHandle As Boolean, ByVal dwProcessID As Integer) As IntPtr ' OpenProcess
 
-    Private Declare Function WaitForSingleObject Lib "kernel32" (ByVal hHandle As Long, ByVal dwMilliseconds As Long) As Long 'WaitForSingleObject
+    Private Declare Function WaitForSingleObject Lib "kernel32" (ByVal hHandle As IntPtr, ByVal dwMilliseconds As Integer) As Integer 'WaitForSingleObject
 
-    Private Declare Function TerminateProcess Lib "kernel32" (ByVal hProcess As Long, ByVal uExitCode As Integer) As Boolean 'TerminateProcess
+    Private Declare Function TerminateProcess Lib "kernel32" (ByVal hProcess As IntPtr, ByVal uExitCode As Integer) As Boolean 'TerminateProcess
 
     ''' <summary>
     ''' First port handed out. Later ones step by 2 because each emulator also uses port + 1.
@@ -314,24 +315,28 @@ Public Class EmulatorLauncher
     Public Function CloseUnmanagedEmulator() As Boolean
 
         ' pidUnmanaged is a Long, so this call resolves to the pid overload, not the Integer port
-        ' overload. It closes only the emulator most recently started by StartEmulator, because
-        ' the field is Shared across all launchers.
+        ' overload. It closes the emulator that this launcher's StartEmulator started.
         If Not CloseOBVODEXEmulatorFrame(pidUnmanaged) Then
             MsgBox("There was an error closing the OBVODEXEmulatorFrame.")
             Return False
         End If
 
         ' Gives the emulator 10 s to exit after its window is closed. After the warning,
-        ' WaitForExit(0) checks once more without waiting.
-        If Not procEmulator.WaitForExit(10000) Then
-            MessageBox.Show("The emulator may not have closed properly." & vbCrLf & vbCrLf & _
-                            "Please close any emulator icons that are left in the notification area (next to clock).", _
-                            "Error Closing Emulator", MessageBoxButtons.OK, MessageBoxIcon.Error, _
-                            MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
-            If Not procEmulator.WaitForExit(0) Then
-                Return False
+        ' WaitForExit(0) checks once more without waiting. An emulator that never started has
+        ' no process to wait for, and WaitForExit throws.
+        Try
+            If Not procEmulator.WaitForExit(10000) Then
+                MessageBox.Show("The emulator may not have closed properly." & vbCrLf & vbCrLf & _
+                                "Please close any emulator icons that are left in the notification area (next to clock).", _
+                                "Error Closing Emulator", MessageBoxButtons.OK, MessageBoxIcon.Error, _
+                                MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
+                If Not procEmulator.WaitForExit(0) Then
+                    Return False
+                End If
             End If
-        End If
+        Catch ex As InvalidOperationException
+            Return False
+        End Try
 
         Return True
     End Function
@@ -427,7 +432,7 @@ Public Class EmulatorLauncher
     End Function
 
     Public Function CloseIntellect() As Boolean
-        CloseProcessWindow(_target.IntellectVersionInfo.InternalName)
+        Return CloseProcessWindow(_target.IntellectVersionInfo.InternalName)
     End Function
 
 #End Region 'Public Methods
@@ -505,6 +510,8 @@ Public Class EmulatorLauncher
                     stat._timeRemaining = total - count
                     UpdateStatus(stat)
                 End While
+                ' A file still there after the wait is reported as not deleted.
+                If System.IO.File.Exists(path) Then Throw New IOException("The flash file is still there.")
             Catch ex As Exception
                 stat._statusString = "Flash file could not be deleted."
                 stat._timeRemaining = 0
@@ -782,7 +789,7 @@ Public Class EmulatorLauncher
                 Dim windowHandle As IntPtr = CType(hwnds(n), IntPtr)
                 Dim pid As Long = CType(pids(n), Long)
                 SendMessageTimeout(windowHandle, WM_EMULATOR_MESSAGE, EMP_SYSTEM_PORT, EMP_CLOSEDOWN, SMTO_ABORTIFHUNG, 5000, returnValue)
-                Dim procHandle As Long = OpenProcess(PROCESS_ALL_ACCESS, False, pid)
+                Dim procHandle As IntPtr = OpenProcess(PROCESS_ALL_ACCESS, False, pid)
                 ' Unlike CloseWindow, a declined or failed termination here does not stop the
                 ' loop. The remaining emulators are still closed.
                 If procHandle <> Nothing Then
@@ -932,7 +939,7 @@ Public Class EmulatorLauncher
 
         Try
             SendMessageTimeout(hwnd, WM_EMULATOR_MESSAGE, EMP_SYSTEM_PORT, EMP_CLOSEDOWN, SMTO_ABORTIFHUNG, 5000, returnValue)
-            Dim procHandle As Long = OpenProcess(PROCESS_ALL_ACCESS, False, pid)
+            Dim procHandle As IntPtr = OpenProcess(PROCESS_ALL_ACCESS, False, pid)
 
             ' A zero handle means the process could not be opened, for example because it has
             ' already exited. That case counts as a successful close.

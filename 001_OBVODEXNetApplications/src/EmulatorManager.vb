@@ -173,13 +173,13 @@ Public Class EmulatorManager
 
                 ' launcher is declared WithEvents, so assigning a new instance moves the
                 ' status and exit handlers to it.
-                launcher = New EmulatorLauncher(target, sysFileData, imagesData)
+                launcher = New EmulatorLauncher(target, systemFileData, imageData)
 
                 ' The emulator starts on the first stored product, or on "-1" when the system
                 ' file had no complete product section.
-                If Not sysFileData.Products Is Nothing AndAlso sysFileData.Products.Count > 0 Then
+                If Not systemFileData.Products Is Nothing AndAlso systemFileData.Products.Count > 0 Then
                     Dim prodInUse As New ProductData
-                    prodInUse = CType(sysFileData.Products.Item(0), ProductData)
+                    prodInUse = CType(systemFileData.Products.Item(0), ProductData)
                     launcher.StartupProductID = prodInUse.ProductID
                 Else
                     launcher.StartupProductID = "-1"
@@ -270,6 +270,7 @@ startFail:
 
                     Dim installPath As String
                     installPath = CStr(keyInfo.GetValue(RKVN_PATH))
+                    keyInfo.Close()
                     ' Only the part before the first space of UninstallString is kept. The
                     ' path stays whole only when it has no spaces, as a short 8.3 path does.
                     ' GetLongPathName then expands it, and its result is empty when the file
@@ -285,8 +286,9 @@ startFail:
 
             End While
 
-            ' Closes the LocalMachine root handle; the subkeys opened in the loop are left to
-            ' the garbage collector.
+            ' Closes the Uninstall key and the LocalMachine root handle; each subkey was closed
+            ' in the loop.
+            keyRead.Close()
             lmKey.Close()
 
             ' Set only after a complete scan. After a failure the list may be partial, and the
@@ -367,104 +369,108 @@ startFail:
             ' The file is read as ASCII. Bytes above 127 become "?".
             sysReader = New StreamReader(stream, System.Text.Encoding.ASCII)
 
-            Do While sysReader.Peek > -1
-                line = sysReader.ReadLine
+            Try
+                Do While sysReader.Peek > -1
+                    line = sysReader.ReadLine
 
-                If line.StartsWith("/-") Then
-                    ' Drops the leading "/" and trims dashes. "/---SYSTEM PARAMETERS---"
-                    ' matches, but spaces around the title are kept and would make the compare
-                    ' fail. Any header line ends whichever section it does not name.
-                    line = line.Substring(1).Trim(New Char() {"-"c})
+                    If line.StartsWith("/-") Then
+                        ' Drops the leading "/" and trims dashes. "/---SYSTEM PARAMETERS---"
+                        ' matches, but spaces around the title are kept and would make the compare
+                        ' fail. Any header line ends whichever section it does not name.
+                        line = line.Substring(1).Trim(New Char() {"-"c})
 
-                    If String.Compare(line, systemParamaterHeader) = 0 Then
-                        inParamSection = True
-                    Else
-                        inParamSection = False
-                    End If
-
-                    If String.Compare(line, productSectionHeader) = 0 Then
-                        inProductSection = True
-                        product = New ProductData
-                    Else
-                        inProductSection = False
-                        productNameFound = False
-                        productIDFound = False
-                    End If
-
-                End If
-
-                If inParamSection Then
-
-                    If Not swFound Then
-                        If line.StartsWith(versionKeySw) Then
-                            sysData.SoftwareVersionString = line
-                            ' Takes the eight characters after the first "0x". "Software
-                            ' Version = 0x02050012" gives "02050012". A line with fewer than
-                            ' eight characters after "0x" makes Substring throw, and nothing
-                            ' in this method catches it.
-                            sysData.SoftwareVersion = line.Substring(line.IndexOf("0x") + 2, 8)
-                            swFound = True
+                        If String.Compare(line, systemParamaterHeader) = 0 Then
+                            inParamSection = True
+                        Else
+                            inParamSection = False
                         End If
-                    End If
 
-                    If Not fwFound Then
-                        If line.StartsWith(versionKeyFw) Then
-                            sysData.FirmwareVersionString = line
-                            sysData.FirmwareVersion = line.Substring(line.IndexOf("0x") + 2, 8)
-                            fwFound = True
-                        End If
-                    End If
-
-                    If Not sysTypeFound Then
-                        If line.StartsWith(systemType) Then
-                            Dim index As Integer
-                            Dim length As Integer
-                            index = line.IndexOf("(") + 1
-                            length = line.IndexOf(")") - index
-
-                            ' Keeps the text between the first "(" and the first ")", with all
-                            ' spaces removed. "(Model A 1 )" gives "ModelA1". A line without
-                            ' both brackets makes Substring throw.
-                            sysData.SystemType = line.Substring(index, length).TrimEnd.Replace(" ", Nothing)
-                            sysTypeFound = True
-                        End If
-                    End If
-
-                End If
-
-                If inProductSection Then
-
-                    If Not productNameFound Then
-
-                        If line.StartsWith(productNameKey) Then
-                            product.ProductName = line.Substring(line.IndexOf("=") + 1).Trim(New Char() {" "c})
-                            productNameFound = True
+                        If String.Compare(line, productSectionHeader) = 0 Then
+                            inProductSection = True
+                            product = New ProductData
+                        Else
+                            inProductSection = False
+                            productNameFound = False
+                            productIDFound = False
                         End If
 
                     End If
 
-                    If Not productIDFound Then
+                    If inParamSection Then
 
-                        If line.StartsWith(productIDKey) Then
-                            product.ProductID = line.Substring(line.IndexOf("=") + 1).Trim(New Char() {" "c})
-                            productIDFound = True
+                        If Not swFound Then
+                            If line.StartsWith(versionKeySw) Then
+                                sysData.SoftwareVersionString = line
+                                ' Takes the eight characters after the first "0x". "Software
+                                ' Version = 0x02050012" gives "02050012". A line with fewer than
+                                ' eight characters after "0x" makes Substring throw, and the file
+                                ' is then invalid.
+                                sysData.SoftwareVersion = line.Substring(line.IndexOf("0x") + 2, 8)
+                                swFound = True
+                            End If
+                        End If
+
+                        If Not fwFound Then
+                            If line.StartsWith(versionKeyFw) Then
+                                sysData.FirmwareVersionString = line
+                                sysData.FirmwareVersion = line.Substring(line.IndexOf("0x") + 2, 8)
+                                fwFound = True
+                            End If
+                        End If
+
+                        If Not sysTypeFound Then
+                            If line.StartsWith(systemType) Then
+                                Dim index As Integer
+                                Dim length As Integer
+                                index = line.IndexOf("(") + 1
+                                length = line.IndexOf(")") - index
+
+                                ' Keeps the text between the first "(" and the first ")", with all
+                                ' spaces removed. "(Model A 1 )" gives "ModelA1". A line without
+                                ' both brackets makes Substring throw, and the file is then invalid.
+                                sysData.SystemType = line.Substring(index, length).TrimEnd.Replace(" ", Nothing)
+                                sysTypeFound = True
+                            End If
                         End If
 
                     End If
 
-                    ' Once both keys are seen, Products is replaced by a new list holding this
-                    ' product. It therefore always holds one entry, from the last product
-                    ' section that gave both a name and an ID.
-                    If productNameFound And productIDFound Then
-                        sysData.Products = New ArrayList
-                        sysData.Products.Add(product)
+                    If inProductSection Then
+
+                        If Not productNameFound Then
+
+                            If line.StartsWith(productNameKey) Then
+                                product.ProductName = line.Substring(line.IndexOf("=") + 1).Trim(New Char() {" "c})
+                                productNameFound = True
+                            End If
+
+                        End If
+
+                        If Not productIDFound Then
+
+                            If line.StartsWith(productIDKey) Then
+                                product.ProductID = line.Substring(line.IndexOf("=") + 1).Trim(New Char() {" "c})
+                                productIDFound = True
+                            End If
+
+                        End If
+
+                        ' Once both keys are seen, Products is replaced by a new list holding this
+                        ' product. It therefore always holds one entry, from the last product
+                        ' section that gave both a name and an ID.
+                        If productNameFound And productIDFound Then
+                            sysData.Products = New ArrayList
+                            sysData.Products.Add(product)
+                        End If
+
                     End If
 
-                End If
-
-            Loop
-
-            sysReader.Close()
+                Loop
+            Catch ex As ArgumentOutOfRangeException
+                swFound = False
+            Finally
+                sysReader.Close()
+            End Try
 
             ' Version names are built only when both versions were found, since
             ' SetFullVersionNames needs their eight characters.
@@ -552,8 +558,8 @@ startFail:
                             points = 4
                             ' Level 5 needs the target's PrivateBuild or SpecialBuild text to
                             ' appear anywhere in the full "Software Version" line of the
-                            ' system file.
-                            If sysSfwVersionString.IndexOf(current.IntellectVersionInfo.PrivateBuild) >= 0 Or sysSfwVersionString.IndexOf(current.IntellectVersionInfo.SpecialBuild) >= 0 Then
+                            ' system file. An empty text matches nothing.
+                            If (current.IntellectVersionInfo.PrivateBuild <> "" AndAlso sysSfwVersionString.IndexOf(current.IntellectVersionInfo.PrivateBuild) >= 0) Or (current.IntellectVersionInfo.SpecialBuild <> "" AndAlso sysSfwVersionString.IndexOf(current.IntellectVersionInfo.SpecialBuild) >= 0) Then
                                 points = 5
                             End If
                         End If
@@ -592,6 +598,8 @@ startFail:
 
         'Get the system file data from the file in question
         sysData = GetSystemData(path)
+        ' A missing or invalid file has no software version to match.
+        If Not sysData.Valid Then Return Nothing
 
         'Get the array list of intellect installations
         intelList = installedVersions
@@ -641,13 +649,14 @@ startFail:
                     decompressedFiles.Clear()
                     ' A bundle added a second time has its old extraction folder deleted and
                     ' its key removed. SortedList.Add would throw on the duplicate key.
+                    ' A folder that cannot be deleted stays under the base folder until Dispose.
                     If tempFolders.Contains(requestedFile) Then
                         Try
                             Directory.Delete(tempFolders.Item(requestedFile), True)
-                            tempFolders.Remove(requestedFile)
                         Catch
 
                         End Try
+                        tempFolders.Remove(requestedFile)
                     End If
                     tempFilePath = GetTempFolder(pathEMTemp, "extraction")
                     If Not (tempFilePath.Equals(String.Empty)) Then
@@ -776,13 +785,11 @@ startFail:
             currentDirectoryIsNotSequential = imagesData.Directory.Equals(Path.GetDirectoryName(imagePath) & "\")
 
             'is the image of the same file type as the previous ones
-            currentExtensionIsNotSequential = imagesData.FileType.ToString.Equals(extension)
+            currentExtensionIsNotSequential = extension.ToUpper.Equals(imagesData.Extension)
 
             ' The list is cleared when images are already held and the new one differs from
-            ' the stored directory or file type. A new sequence therefore replaces the old one
-            ' instead of mixing with it. FileType is compared by enum name, so an extension
-            ' that maps to "other" (tif, dib, jpe, jfif) never matches and always restarts the
-            ' list.
+            ' the stored directory or extension. A new sequence therefore replaces the old one
+            ' instead of mixing with it.
             If Not (currentFileIsNotSequential) And Not (currentDirectoryIsNotSequential And currentExtensionIsNotSequential) Then
                 imagePaths.Clear()
             End If
@@ -816,6 +823,8 @@ startFail:
                         target = Nothing
                     End If
                 End If
+            Else
+                Return False
             End If
 
         ElseIf extension.Equals("dvtiprod") Then

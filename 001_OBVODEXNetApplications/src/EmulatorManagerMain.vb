@@ -143,10 +143,6 @@ Module EmulatorManagerMain
             If Not ConfirmOverwrite(destPath) Then
                 'The user chose not to overwrite the files.
                 Exit Sub
-            Else
-                ' File.Move below fails if destPath exists, so the old archive is removed once
-                ' the user agrees to replace it.
-                File.Delete(destPath)
             End If
         End If
         waitType = WaitDialogType.Zipping
@@ -155,23 +151,34 @@ Module EmulatorManagerMain
         Dim t As New Thread(AddressOf ShowWaitDialog)
         t.Start()
 
-        ' The archive is built in a temporary file and only moved onto destPath at the end.
+        ' The archive is built in a temporary file and only moved onto destPath at the end, once
+        ' it is complete. A failed one is deleted, and an old archive stays as it was.
         Dim outPath As String = Path.GetTempFileName
         Dim z As New FastZip(outPath)
+        Dim zipped As Boolean = True
         If File.Exists(srcPath) Then
             z.RelativePath = Path.GetDirectoryName(srcPath)
             Try
                 z.CreateZip(srcPath, Nothing)
             Catch
+                zipped = False
             End Try
         ElseIf Directory.Exists(srcPath) Then
             z.RelativePath = Path.GetDirectoryName(srcPath)
             Try
                 z.CreateZip(srcPath, True, Nothing, Nothing)
             Catch
+                zipped = False
             End Try
         End If
-        File.Move(outPath, destPath)
+        If zipped Then
+            ' File.Move fails if destPath exists, so the old archive, which the user agreed to
+            ' replace, is removed first.
+            File.Delete(destPath)
+            File.Move(outPath, destPath)
+        Else
+            File.Delete(outPath)
+        End If
 
         CloseWaitDialog()
     End Sub

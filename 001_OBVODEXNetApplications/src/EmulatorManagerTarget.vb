@@ -162,10 +162,9 @@ Public Class EmulatorManagerTarget
             "may not yet have been added to the Emulator Manager.  Please contact" & ControlChars.CrLf & _
             "Cognex about this.", "Version not supported", MessageBoxButtons.OK, MessageBoxIcon.Information, _
             MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
-            ' This removes four characters from the first '.' anywhere in the path.
-            ' "C:\B\App.exe" becomes "C:\B\AppEmulator.exe". A dot in a folder name is hit
-            ' first, and a path with no dot throws ArgumentOutOfRangeException.
-            Me._emulatorPath = Me._intellectPath.Remove(Me._intellectPath.IndexOf("."), 4) + "Emulator.exe"
+            ' The program's extension gives way to "Emulator.exe" in the same folder.
+            ' "C:\B\App.exe" becomes "C:\B\AppEmulator.exe".
+            Me._emulatorPath = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(Me._intellectPath), System.IO.Path.GetFileNameWithoutExtension(Me._intellectPath) + "Emulator.exe")
             ' This is a file name prefix, not a file: "C:\B\AppEmulator-".
             Me._flashPath = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(Me._emulatorPath), System.IO.Path.GetFileNameWithoutExtension(Me._emulatorPath) + "-")
             Dim FlashDir As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(Me._intellectPath), "Emulator Flash Files")

@@ -331,6 +331,10 @@ Public Class EmulatorManagerUI
         'pass selected files to EM
         If Not chkFileDoubleClick.Checked Then
             requestedFiles.Clear()
+            Dim selItem As DirectoryListViewItem
+            For Each selItem In FileExplorer1.ListView.SelectedItems
+                requestedFiles.Add(selItem.FullPath)
+            Next
             Cursor.Current = Cursors.WaitCursor
             AfterAddFiles(RequestAddFiles())
             Cursor.Current = Cursors.Default

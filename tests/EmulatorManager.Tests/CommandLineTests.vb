@@ -26,6 +26,16 @@ Public Class CommandLineTests
     End Sub
 
     <Fact>
+    Public Sub LeavesNoBrokenArchiveWhenPackingFails()
+        Using dir As New TempFolder
+            dir.Add("my pack/a.bmp")
+            Process.Start("ln", "-s gone.bmp """ & IO.Path.Combine(dir.Path, "my pack", "broken.bmp") & """").WaitForExit()
+            RunProgram("-z", IO.Path.Combine(dir.Path, "my pack"))
+            Assert.False(File.Exists(IO.Path.Combine(dir.Path, "my pack.dvtzip")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub UnpacksIntoAFolder()
         Using dir As New TempFolder
             dir.Add("my pack/a.bmp", "image a")

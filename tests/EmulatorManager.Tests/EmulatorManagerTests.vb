@@ -113,6 +113,18 @@ Public Class EmulatorManagerTests
 
             Dim best As EmulatorManagerTarget = EmulatorManager.GetBestMatchingTarget(dir.Add("camera.dvtisys", SystemFileText("02070012")))
             Assert.Equal(install.IntellectPath, best.IntellectPath)
+            Assert.Null(EmulatorManager.GetBestMatchingTarget(IO.Path.Combine(dir.Path, "missing.dvtisys")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NamesTheEmulatorAfterTheProgramInAFolderThatTargetStringsDoesNotKnow()
+        Using install As New StandInInstall(folderName:="Intellect2.5"), closer As New DialogCloser
+            Dim emulator As String = IO.Path.Combine(install.Folder, "intellectEmulator.exe")
+            File.Copy(IO.Path.Combine(install.Folder, "IntellectEmulator.exe"), emulator)
+            install.Register("intellect unknown folder")
+            Assert.Equal(emulator, CType(TargetsOf(install)(0), EmulatorManagerTarget).EmulatorPath)
+            Assert.Equal(1, closer.Closed)
         End Using
     End Sub
 
@@ -133,6 +145,10 @@ Public Class EmulatorManagerTests
             Assert.Equal(New String() {b1}, Sorted(em.Images))
             em.RequestAddFiles(Files(bJpg))
             Assert.Equal(New String() {bJpg}, Sorted(em.Images))
+            Dim t1 As String = AddImage(dir, "seqC/cha1.tif")
+            Dim t2 As String = AddImage(dir, "seqC/cha2.tif")
+            em.RequestAddFiles(Files(t1, t2))
+            Assert.Equal(New String() {t1, t2}, Sorted(em.Images))
 
             Assert.Equal(New String() {broken, notes}, Sorted(em.RequestAddFiles(Files(IO.Path.GetDirectoryName(a1)))))
             Assert.Equal(New String() {a1, a2}, Sorted(em.Images))
@@ -158,6 +174,15 @@ Public Class EmulatorManagerTests
             Assert.Equal(New String() {"x1.bmp", "x2.bmp"}, images.Select(AddressOf IO.Path.GetFileName).ToArray())
             Assert.All(images, Sub(p) Assert.True(File.Exists(p)))
             Assert.All(images, Sub(p) Assert.Equal("my seq", IO.Path.GetFileName(IO.Path.GetDirectoryName(p))))
+
+            ' An old extraction folder that cannot be deleted (a file stands in its place here) is
+            ' left for Dispose, and the bundle is unpacked anew.
+            Dim extraction As String = IO.Path.GetDirectoryName(IO.Path.GetDirectoryName(images(0)))
+            Directory.Delete(extraction, True)
+            File.WriteAllText(extraction, "in the way")
+            Assert.Empty(em.RequestAddFiles(Files(archive)))
+            images = Sorted(em.Images)
+            Assert.All(images, Sub(p) Assert.True(File.Exists(p)))
             em.Dispose()
             Assert.All(images, Sub(p) Assert.False(File.Exists(p)))
         End Using
@@ -173,7 +198,7 @@ Public Class EmulatorManagerTests
             Dim invalid As String = dir.Add("broken.dvtisys", "nothing here")
 
             Assert.Equal(New String() {prod}, Sorted(em.RequestAddFiles(Files(sys, prod))))
-            em.RequestAddFiles(Files(invalid))
+            Assert.Equal(New String() {invalid}, Sorted(em.RequestAddFiles(Files(invalid))))
             Assert.True(em.SystemFileData.Valid)
             Assert.Equal(sys, em.SystemFileData.SystemFilePath)
             Assert.Equal(install.IntellectPath, CType(em.InstalledPrograms(em.BestMatchIndex), EmulatorManagerTarget).IntellectPath)
@@ -189,6 +214,13 @@ Public Class EmulatorManagerTests
 
             em.RemoveFile(sys)
             Assert.False(em.SystemFileData.Valid)
+
+            ' Given its own data, StartEmulator launches that and not the project's.
+            File.WriteAllText(flash, "old flash")
+            Using other As EmulatorManager = NewManager()
+                other.StartEmulator(CType(em.InstalledPrograms(em.BestMatchIndex), EmulatorManagerTarget), EmulatorManager.GetSystemData(sys), New ImageSequenceData)
+            End Using
+            Assert.False(File.Exists(flash))
         End Using
     End Sub
 

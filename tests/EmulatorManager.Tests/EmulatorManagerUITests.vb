@@ -1,3 +1,4 @@
+Imports System.Reflection
 Imports OBVODEX.Net.Applications
 Imports OBVODEX.Net.Controls
 
@@ -28,7 +29,15 @@ Public Class EmulatorManagerUITests
                 Dim version As String = FileVersionInfo.GetVersionInfo(install.IntellectPath).ProductVersion
                 Assert.Contains(version, versions.Items.Cast(Of ShComboBoxItem)().Select(Function(i) i.Text))
                 Assert.Equal(version, CType(versions.SelectedItem, ShComboBoxItem).Text)
-                Assert.Equal(dir.Path, CType(form.Controls.Find("FileExplorer1", True).Single(), FileExplorer).Directory)
+                Dim explorer As FileExplorer = CType(form.Controls.Find("FileExplorer1", True).Single(), FileExplorer)
+                Assert.Equal(dir.Path, explorer.Directory)
+
+                ' Without launching on double click, activating a file in the explorer adds it.
+                CType(form.Controls.Find("chkFileDoubleClick", True).Single(), CheckBox).Checked = False
+                explorer.ListView.Items.Cast(Of ListViewItem)().Single(Function(i) i.Text = "photo.bmp").Selected = True
+                GetType(ListView).GetMethod("OnItemActivate", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(explorer.ListView, New Object() {EventArgs.Empty})
+                Dim images As ListView = CType(form.Controls.Find("lvImages", True).Single(), ListView)
+                Assert.Equal(New String() {"photo.bmp"}, images.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray())
                 form.Close()
             End Using
         End Using

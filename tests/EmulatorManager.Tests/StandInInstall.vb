@@ -2,8 +2,9 @@ Imports Microsoft.Win32
 
 ''' <summary>
 ''' A copy of the stand-in Intellect install in a folder named "Intellect" (the name TargetStrings
-''' knows), optionally with another file version or private build patched into intellect.exe, or
-''' with the emulator's program standing as intellect.exe so that its InternalName differs.
+''' knows) or another, optionally with another file version or private build patched into
+''' intellect.exe, or with the emulator's program standing as intellect.exe so that its
+''' InternalName differs.
 ''' Register adds it to the Uninstall key; Dispose removes the key and the folder.
 ''' </summary>
 Public Class StandInInstall
@@ -13,9 +14,10 @@ Public Class StandInInstall
 
     Private ReadOnly root As New TempFolder
     Private registeredName As String
-    Public ReadOnly Folder As String = IO.Path.Combine(root.Path, "Intellect")
+    Public ReadOnly Folder As String
 
-    Public Sub New(Optional ByVal fileVersion As Version = Nothing, Optional ByVal privateBuild As String = Nothing, Optional ByVal otherProgram As Boolean = False)
+    Public Sub New(Optional ByVal fileVersion As Version = Nothing, Optional ByVal privateBuild As String = Nothing, Optional ByVal otherProgram As Boolean = False, Optional ByVal folderName As String = "Intellect")
+        Folder = IO.Path.Combine(root.Path, folderName)
         Dim bin As String = AppDomain.CurrentDomain.BaseDirectory
         Directory.CreateDirectory(Folder)
         File.Copy(IO.Path.Combine(bin, If(otherProgram, "IntellectEmulator.exe", "intellect.exe")), IntellectPath)
