@@ -127,6 +127,17 @@ Public Class DirectoryListView
       _dateTime = DateTime.Now
    End Sub
 
+   ''' <summary>
+   ''' The watcher and its timer go with the control, so no refresh reaches it once it is gone.
+   ''' </summary>
+   Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+      If disposing Then
+         watcher.Dispose()
+         fileSystemTimer.Dispose()
+      End If
+      MyBase.Dispose(disposing)
+   End Sub
+
 #End Region
 
 #Region " Public Methods "
@@ -267,16 +278,16 @@ Public Class DirectoryListView
    Public Function CreateFolder() As String
       'Assists the application in creating new folders.  Turns off views from listening to the
       '   events, to avoid multiple notifications and meet listview item label creation "behavior".
+      'Don't let the created folder automatically refresh the folder.  Needed because
+      '   the label won't edit if the item is scheduled to be refreshed.
+      Dim bInitialWatchFileState As Boolean = WatchFileSystem
+      WatchFileSystem = False
+
       Dim s As String = GetTempFolder(CurrentDirectory, "New Folder")
       ' GetTempFolder has already created the folder, so the CreateDirectory below finds it and
       ' does nothing. When all 100 names are taken, s is String.Empty, CreateDirectory throws,
       ' and String.Empty is returned.
       _newFolder = False
-
-      'Don't let the created folder automatically refresh the folder.  Needed because
-      '   the label won't edit if the item is scheduled to be refreshed.
-      Dim bInitialWatchFileState As Boolean = WatchFileSystem
-      WatchFileSystem = False
 
       Try
          Directory.CreateDirectory(s)
@@ -387,8 +398,11 @@ Public Class DirectoryListView
    Private Sub AddDirectories()
       Dim directory As System.IO.DirectoryInfo
       Dim root As New DirectoryInfo(_currentDirectory)
+      ' Listed before BeginUpdate, so that a folder that cannot be listed leaves the control
+      ' drawing.
+      Dim directories() As DirectoryInfo = root.GetDirectories()
       Me.BeginUpdate()
-      For Each directory In root.GetDirectories()
+      For Each directory In directories
          Dim newFolder As New DirectoryListViewItem(directory.Name)
          newFolder.FullPath = directory.FullName
          newFolder.ItemType = DirectoryListViewItem.FSOType.Folder
@@ -398,7 +412,7 @@ Public Class DirectoryListView
          ' (blank for folders), type, then date.
          newFolder.SubItems.Add("")
          newFolder.SubItems.Add("File Folder")
-         newFolder.SubItems.Add(directory.LastAccessTime.ToString)
+         newFolder.SubItems.Add(directory.LastWriteTime.ToString)
          If Me.View = View.Details Then
             newFolder.UseItemStyleForSubItems = False
             newFolder.BackColor = COL_0_BACKCOLOR
@@ -410,8 +424,9 @@ Public Class DirectoryListView
 
    Private Sub AddFiles()
       Dim root As New DirectoryInfo(_currentDirectory)
+      Dim files() As FileInfo = root.GetFiles()
       Me.BeginUpdate()
-      For Each fi As FileInfo In root.GetFiles()
+      For Each fi As FileInfo In files
          ' A "*.*" entry shows every file. Otherwise entries must be lowercase "*.ext". For
          ' "Notes.TXT" the lookup is "*.txt", and a file without an extension matches only "*".
          If _fileTypes.Contains("*.*") Or _fileTypes.Contains("*" & fi.Extension.ToLower()) Then
@@ -423,7 +438,7 @@ Public Class DirectoryListView
             'Contient le libellé à mettre dans la cellule.
             li.SubItems.Add(Format((fi.Length / TO_KB), "###,###,##0") & " KB")
             li.SubItems.Add("File")
-            li.SubItems.Add(fi.LastAccessTime.ToString)
+            li.SubItems.Add(fi.LastWriteTime.ToString)
             If Me.View = View.Details Then
                li.UseItemStyleForSubItems = False
                li.BackColor = COL_0_BACKCOLOR
@@ -457,6 +472,8 @@ Public Class DirectoryListView
          If currentDrive.IsReady Then
             strName = currentDrive.ShareName
             strLabel = currentDrive.VolumeName
+            ' Only network drives have a share name; a local drive shows its volume label.
+            If strName.Length = 0 Then strName = strLabel
             totalSpace = currentDrive.TotalSize
             freeSpace = currentDrive.FreeSpace
             availableSpace = currentDrive.AvailableSpace

@@ -185,7 +185,7 @@ Public Class FileExplorer
 
     <System.ComponentModel.Browsable(True) _
         , System.ComponentModel.Description("Indicates whether a file's associated program will be launched when the item is activated.") _
-        , System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Content)> _
+        , System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Visible)> _
     Public Property LaunchOnItemActivate() As Boolean
         Get
             Return Me.DirectoryListView1.LaunchOnItemActivate

@@ -344,6 +344,8 @@ Public Class FilmStrip
         End If
         ' Measured before RemoveAt, while the control is still in the panel.
         shift = Panel1.Controls(index).Width + shift
+        ' A removed selection is cleared, so that the next added image becomes selected.
+        If Panel1.Controls(index) Is selectedControl Then selectedControl = Nothing
 
         ' Remove the image
         Panel1.Controls.RemoveAt(index)
@@ -433,7 +435,10 @@ Public Class FilmStrip
 
             Me.NonselectedHighlightColor = Color.Black
 
+            ' The border made for the previous size is released once the new one is shown.
+            Dim oldBorder As Image = Me.StripBackgroundImage
             Me.StripBackgroundImage = cbThumb
+            If oldBorder IsNot Nothing Then oldBorder.Dispose()
         End If
     End Sub
 

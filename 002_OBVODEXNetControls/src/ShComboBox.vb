@@ -31,9 +31,6 @@ Public Class ShComboBox
         ' Owner drawing is what makes OnDrawItem run for each entry, and Fixed gives every
         ' entry the same height.
         Me.DrawMode = DrawMode.OwnerDrawFixed
-        ' The image list handle is shared by every instance, so constructing any ShComboBox
-        ' clears it for all of them; set hImageList after the controls are created.
-        _himl = IntPtr.Zero
     End Sub
 
     ' Called to display each item, can override either this or drawitem
@@ -48,6 +45,7 @@ Public Class ShComboBox
 
         Dim SH As ShComboBoxItem = New ShComboBoxItem
         Dim sz As New Size(0, 0)
+        Dim textBrush As New SolidBrush(e.ForeColor)
         itembounds = New Rectangle(0, 0, 0, 0)
 
         Try
@@ -61,20 +59,21 @@ Public Class ShComboBox
                 g.DrawIcon(ico, itembounds.Left + iconleft, itembounds.Top)
                 ' Text starts after the icon, e.g. Offset 10 and a 16-pixel icon put it at
                 ' Left + 26.
-                g.DrawString(SH.Text, e.Font, New SolidBrush(e.ForeColor), CSng(itembounds.Left + sz.Width + iconleft), CSng(itembounds.Top))
+                g.DrawString(SH.Text, e.Font, textBrush, CSng(itembounds.Left + sz.Width + iconleft), CSng(itembounds.Top))
                 ' Releases the handle from ImageList_GetIcon, which Icon.FromHandle does not
                 ' take ownership of.
                 DestroyIcon(ico.Handle)
             Else
-                e.Graphics.DrawString(SH.Text, e.Font, New SolidBrush(e.ForeColor), CSng(itembounds.Left + iconleft), CSng(itembounds.Top))
+                e.Graphics.DrawString(SH.Text, e.Font, textBrush, CSng(itembounds.Left + iconleft), CSng(itembounds.Top))
             End If
         Catch ex As Exception
             If Not e.Index = -1 Then
-                e.Graphics.DrawString(Me.Items(e.Index).ToString, e.Font, New SolidBrush(e.ForeColor), CSng(itembounds.Left + iconleft), CSng(itembounds.Top))
+                e.Graphics.DrawString(Me.Items(e.Index).ToString, e.Font, textBrush, CSng(itembounds.Left + iconleft), CSng(itembounds.Top))
             Else
-                e.Graphics.DrawString(Text, e.Font, New SolidBrush(e.ForeColor), CSng(itembounds.Left + iconleft), CSng(itembounds.Top))
+                e.Graphics.DrawString(Text, e.Font, textBrush, CSng(itembounds.Left + iconleft), CSng(itembounds.Top))
             End If
         End Try
+        textBrush.Dispose()
 
         ' Raises DrawItem so handlers can still draw over the entry.
         MyBase.OnDrawItem(e)

@@ -85,6 +85,24 @@ Public Class DirectoryListViewTests
     End Sub
 
     <Fact>
+    Public Sub RefreshesItselfOnItsOwnThreadWhenAFileAppears()
+        Using dir As New TempFolder, view As New TestListView
+            view.DirectoryNew(dir.Path)
+            view.WatchFileSystem = True
+            Dim threads As New List(Of Integer)
+            AddHandler view.FileCreated, Sub(sender, e) threads.Add(Threading.Thread.CurrentThread.ManagedThreadId)
+            dir.Add("late.bmp")
+            Dim limit As Date = Date.Now.AddSeconds(10)
+            While view.Names().Length = 0 AndAlso Date.Now < limit
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            End While
+            Assert.Equal(New String() {"late.bmp"}, view.Names())
+            Assert.All(threads, Sub(id) Assert.Equal(Threading.Thread.CurrentThread.ManagedThreadId, id))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ListsOnlyTheFileTypesAskedFor()
         Using dir As New TempFolder
             dir.Add("a.bmp")

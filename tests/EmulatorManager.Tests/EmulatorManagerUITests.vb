@@ -43,4 +43,17 @@ Public Class EmulatorManagerUITests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AnotherVersionsComboKeepsTheSharedIconList()
+        Dim before As IntPtr = ShComboBox.hImageList
+        Try
+            ShComboBox.hImageList = New IntPtr(4096)
+            Using second As New ShComboBox
+                Assert.Equal(New IntPtr(4096), ShComboBox.hImageList)
+            End Using
+        Finally
+            ShComboBox.hImageList = before
+        End Try
+    End Sub
+
 End Class
