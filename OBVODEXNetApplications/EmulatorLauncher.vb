@@ -158,7 +158,7 @@ Public Class EmulatorLauncher
         SetImageTypeString()
 
         ' Product "0" is shown unless the caller sets another ID.
-        _startupProductID = CStr(0)
+        _startupProductID = "0"
 
         hwnds = New ArrayList
         pids = New ArrayList
@@ -689,7 +689,7 @@ Public Class EmulatorLauncher
 
         Dim res As Long
 
-        Dim PID As Long = Decimal.Zero
+        Dim PID As Long = 0
         ' Indices 0 to 2. Element 0 receives the process ID and element 1 the thread ID that
         ' GetWindowThreadProcessId returns.
         Dim dr(2) As Long
@@ -752,8 +752,7 @@ Public Class EmulatorLauncher
         ports.Clear()
 
         Dim hwnd As IntPtr
-        Dim windows As New ArrayList
-        windows = GetMainWindowHandles()
+        Dim windows As ArrayList = GetMainWindowHandles()
         Dim classString As New System.Text.StringBuilder(256)
         Dim port As Integer
         Dim pid As Long
@@ -794,11 +793,11 @@ Public Class EmulatorLauncher
                 ' loop. The remaining emulators are still closed.
                 If procHandle <> Nothing Then
                     If WaitForSingleObject(procHandle, 5000) = WAIT_TIMEOUT Then
-                        Dim option_Renamed As MsgBoxResult
-                        option_Renamed = MsgBox("The emulator cannot be closed gracefully." & ControlChars.CrLf & _
+                        Dim answer As MsgBoxResult
+                        answer = MsgBox("The emulator cannot be closed gracefully." & ControlChars.CrLf & _
                         "Would you like me to terminate it forcefully?" & ControlChars.CrLf & ControlChars.CrLf & _
                         "WARNING: Terminating a process can cause undesired results including loss of data and system instability.  The process will not be given the chance to save its state or data before it is terminated.  Are you sure you want to terminate the process?", MsgBoxStyle.YesNo, "Emulator Manager Warning")
-                        If option_Renamed = MsgBoxResult.Yes Then
+                        If answer = MsgBoxResult.Yes Then
                             If TerminateProcess(procHandle, 0) Then
                             Else
                                 MsgBox("The process could not be terminated." & ControlChars.CrLf & "Please close it manually.")
@@ -946,12 +945,12 @@ Public Class EmulatorLauncher
             If procHandle <> Nothing Then
                 If WaitForSingleObject(procHandle, 5000) = WAIT_TIMEOUT Then
 
-                    Dim option_Renamed As MsgBoxResult
-                    option_Renamed = MsgBox("The emulator cannot be closed gracefully." & ControlChars.CrLf & _
+                    Dim answer As MsgBoxResult
+                    answer = MsgBox("The emulator cannot be closed gracefully." & ControlChars.CrLf & _
                      "Would you like me to terminate it forcefully?" & ControlChars.CrLf & ControlChars.CrLf & _
                      "WARNING: Terminating a process can cause undesired results including loss of data and system instability.  The process will not be given the chance to save its state or data before it is terminated.  Are you sure you want to terminate the process?", MsgBoxStyle.YesNo, "Emulator Manager Warning")
 
-                    If option_Renamed = MsgBoxResult.Yes Then
+                    If answer = MsgBoxResult.Yes Then
                         If TerminateProcess(procHandle, 0) Then
                         Else
                             MsgBox("The process could not be terminated." & vbCrLf & "Please close it manually.")
