@@ -520,23 +520,21 @@ startFail:
         sysSwVersionBuild = Val(sysSwVersionString.Substring(6, 2))
 
         'system build string for comparison
-        Dim sysSfwVersionString As String
-        Dim sysFwVersionString2 As String
+        Dim sysSwVersionLine As String
 
-        sysSfwVersionString = sysData.SoftwareVersionString
-        sysFwVersionString2 = sysData.FirmwareVersionString
+        sysSwVersionLine = sysData.SoftwareVersionString
 
         'set internal maximum to -1
-        Dim max As Integer
-        max = -1
+        Dim maxPoints As Integer
+        maxPoints = -1
 
         'set return value for best match to -1
-        Dim maxPnt As Integer
-        maxPnt = -1
+        Dim bestIndex As Integer
+        bestIndex = -1
 
-        'setup pointer
-        Dim pnt As Integer
-        pnt = 0
+        'setup index
+        Dim index As Integer
+        index = 0
 
         Dim current As EmulatorManagerTarget
         Dim points As Integer = 0
@@ -559,7 +557,7 @@ startFail:
                             ' Level 5 needs the target's PrivateBuild or SpecialBuild text to
                             ' appear anywhere in the full "Software Version" line of the
                             ' system file. An empty text matches nothing.
-                            If (current.IntellectVersionInfo.PrivateBuild <> "" AndAlso sysSfwVersionString.IndexOf(current.IntellectVersionInfo.PrivateBuild) >= 0) Or (current.IntellectVersionInfo.SpecialBuild <> "" AndAlso sysSfwVersionString.IndexOf(current.IntellectVersionInfo.SpecialBuild) >= 0) Then
+                            If (current.IntellectVersionInfo.PrivateBuild <> "" AndAlso sysSwVersionLine.IndexOf(current.IntellectVersionInfo.PrivateBuild) >= 0) Or (current.IntellectVersionInfo.SpecialBuild <> "" AndAlso sysSwVersionLine.IndexOf(current.IntellectVersionInfo.SpecialBuild) >= 0) Then
                                 points = 5
                             End If
                         End If
@@ -568,17 +566,17 @@ startFail:
             End If
 
             'determine if current target is higher up the chain
-            If points >= max Then
+            If points >= maxPoints Then
                 ' Using >= lets a later target win a tie. Every target scores at least 0, so
                 ' -1 comes back only for an empty list.
-                max = points
-                maxPnt = pnt
+                maxPoints = points
+                bestIndex = index
             End If
-            pnt = pnt + 1
+            index = index + 1
         Loop
 
         'return the index of the installed version best matching the system file
-        Return maxPnt
+        Return bestIndex
 
     End Function
 
@@ -594,7 +592,7 @@ startFail:
 
         Dim sysData As SystemData
         Dim intelList As ArrayList
-        Dim maxPnt As Integer
+        Dim bestIndex As Integer
 
         'Get the system file data from the file in question
         sysData = GetSystemData(path)
@@ -605,12 +603,12 @@ startFail:
         intelList = installedVersions
 
         'Find the best matching version
-        maxPnt = EmulatorManager.GetBestMatchIndex(sysData, intelList)
+        bestIndex = EmulatorManager.GetBestMatchIndex(sysData, intelList)
 
         'Check it.
-        If maxPnt <> -1 Then
+        If bestIndex <> -1 Then
             ' The index refers to installedVersions, which was scanned at least once above.
-            Return CType(intelList.Item(maxPnt), EmulatorManagerTarget)
+            Return CType(intelList.Item(bestIndex), EmulatorManagerTarget)
         Else
             Return Nothing
         End If
@@ -639,8 +637,8 @@ startFail:
             If File.Exists(requestedFile) Then
                 'file is actually a file, so check if the image is zipped
                 'to determine whether or not to decompress the file
-                Dim tempFilePath As String
-                Dim extensionString As String
+                Dim extractionFolder As String
+                Dim decompressedFile As String
                 fileExtension = Path.GetExtension(requestedFile).TrimStart(New Char() {"."c}).ToLower
 
                 If fileExtension.Equals("dvtzip") Then
@@ -658,18 +656,18 @@ startFail:
                         End Try
                         tempFolders.Remove(requestedFile)
                     End If
-                    tempFilePath = GetTempFolder(pathEMTemp, "extraction")
-                    If Not (tempFilePath.Equals(String.Empty)) Then
-                        tempFolders.Add(requestedFile, tempFilePath)
-                        Decompress(requestedFile, tempFilePath)
+                    extractionFolder = GetTempFolder(pathEMTemp, "extraction")
+                    If Not (extractionFolder.Equals(String.Empty)) Then
+                        tempFolders.Add(requestedFile, extractionFolder)
+                        Decompress(requestedFile, extractionFolder)
                     End If
                     Dim enumDecompressedFiles As Collections.Specialized.StringEnumerator
                     enumDecompressedFiles = decompressedFiles.GetEnumerator
                     While enumDecompressedFiles.MoveNext
-                        extensionString = enumDecompressedFiles.Current
+                        decompressedFile = enumDecompressedFiles.Current
                         ' When no extraction folder could be made, nothing was decompressed,
                         ' the cleared list stays empty, and the bundle adds no files.
-                        tempFiles.Add(Path.Combine(tempFilePath, extensionString))
+                        tempFiles.Add(Path.Combine(extractionFolder, decompressedFile))
                     End While
                 Else
                     'file is not zipped, so add the complete file path to the list
@@ -706,7 +704,7 @@ startFail:
         Dim extension As String
         Dim fileName As String
         Dim filePath As String
-        Dim nonImageFiles As New Collections.Specialized.StringCollection
+        Dim excludedFiles As New Collections.Specialized.StringCollection
 
         Dim imageCounter As Integer = 0
         Dim systemCounter As Integer = 0
@@ -723,22 +721,22 @@ startFail:
                     If AddImage(filePath) Then
                         imageCounter = imageCounter + 1
                     Else
-                        nonImageFiles.Add(filePath)
+                        excludedFiles.Add(filePath)
                     End If
                 ElseIf supportedSystemFileTypes.Contains(extension) Then
                     If AddSystemFile(filePath) Then
                         systemCounter = systemCounter + 1
                     Else
-                        nonImageFiles.Add(filePath)
+                        excludedFiles.Add(filePath)
                     End If
                 End If
             Else
-                nonImageFiles.Add(filePath)
+                excludedFiles.Add(filePath)
             End If
 
         End While
 
-        Return nonImageFiles
+        Return excludedFiles
 
     End Function
 
@@ -754,9 +752,9 @@ startFail:
             Return True
         End If
 
-        Dim currentFileIsNotSequential As Boolean = False
-        Dim currentExtensionIsNotSequential As Boolean = False
-        Dim currentDirectoryIsNotSequential As Boolean = False
+        Dim isFirstImage As Boolean = False
+        Dim isSameExtension As Boolean = False
+        Dim isSameDirectory As Boolean = False
 
         'extract required info from filePath and fileName
         fileName = Path.GetFileName(imagePath)
@@ -779,18 +777,18 @@ startFail:
         If checkImagePath Then
 
             'is this the first image
-            currentFileIsNotSequential = imagePaths.Count.Equals(0)
+            isFirstImage = imagePaths.Count.Equals(0)
 
             'is the image in the same directory as the previous ones
-            currentDirectoryIsNotSequential = imagesData.Directory.Equals(Path.GetDirectoryName(imagePath) & "\")
+            isSameDirectory = imagesData.Directory.Equals(Path.GetDirectoryName(imagePath) & "\")
 
             'is the image of the same file type as the previous ones
-            currentExtensionIsNotSequential = extension.ToUpper.Equals(imagesData.Extension)
+            isSameExtension = extension.ToUpper.Equals(imagesData.Extension)
 
             ' The list is cleared when images are already held and the new one differs from
             ' the stored directory or extension. A new sequence therefore replaces the old one
             ' instead of mixing with it.
-            If Not (currentFileIsNotSequential) And Not (currentDirectoryIsNotSequential And currentExtensionIsNotSequential) Then
+            If Not (isFirstImage) And Not (isSameDirectory And isSameExtension) Then
                 imagePaths.Clear()
             End If
         End If
@@ -970,23 +968,23 @@ startFail:
     End Function
 
     Private Shared Function GetTempFolder(ByVal startDirectory As String, ByVal tempPrefix As String) As String
-        Dim pnt As Integer
+        Dim index As Integer
         Dim dirName As String
-        pnt = 0
+        index = 0
 
         ' Tries up to 100 numbered names and skips names that exist or cannot be created.
-        While pnt < 100
-            dirName = Path.Combine(startDirectory, tempPrefix & pnt)
+        While index < 100
+            dirName = Path.Combine(startDirectory, tempPrefix & index)
             If Not Directory.Exists(dirName) Then
                 Try
                     Directory.CreateDirectory(dirName)
                     Return dirName
                 Catch
 
-                    pnt = pnt + 1
+                    index = index + 1
                 End Try
             Else
-                pnt = pnt + 1
+                index = index + 1
             End If
 
         End While
