@@ -141,20 +141,20 @@ Public Class EmulatorManagerTarget
         Me._intellectPath = IntellectExePath
 
         'Determine emulator path based on intellect path
-        Dim emPath As String = System.IO.Path.GetFileName(System.IO.Path.GetDirectoryName(IntellectExePath))
+        Dim folderName As String = System.IO.Path.GetFileName(System.IO.Path.GetDirectoryName(IntellectExePath))
         ' Strings are read from the assembly that called this constructor, not necessarily
         ' this one.
-        Dim thisAssembly As Assembly = System.Reflection.Assembly.GetCallingAssembly()
-        Dim rm As New System.Resources.ResourceManager("OBVODEX.Net.Applications.TargetStrings", thisAssembly)
+        Dim callingAssembly As Assembly = System.Reflection.Assembly.GetCallingAssembly()
+        Dim rm As New System.Resources.ResourceManager("OBVODEX.Net.Applications.TargetStrings", callingAssembly)
         rm.IgnoreCase = True
-        Dim emString As String = rm.GetString(emPath)
+        Dim emString As String = rm.GetString(folderName)
         If Not emString Is Nothing Then
             ' The entry must hold at least three ';'-separated fields: emulator path, flash
             ' path and camera type prefix. Fewer fields throw IndexOutOfRangeException.
-            Dim prefix() As String = emString.Split(CChar(";"))
-            emuRelPath = prefix(0)
-            flashRelPath = prefix(1)
-            camTypePrefix = prefix(2)
+            Dim fields() As String = emString.Split(CChar(";"))
+            emuRelPath = fields(0)
+            flashRelPath = fields(1)
+            camTypePrefix = fields(2)
             Me._emulatorPath = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(IntellectExePath), emuRelPath)
             Me._flashPath = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(IntellectExePath), flashRelPath)
         Else
