@@ -128,14 +128,14 @@ Public Class EmulatorManagerUI
         ShImageList.SetLVImageList(lvImages.Handle, SHGFI_SizeEnum.SHGFI_SMALLICON)
         ShImageList.SetLVImageList(lvImages.Handle, SHGFI_SizeEnum.SHGFI_LARGEICON)
         ' The shared small-icon list must be handed to ShComboBox before
-        ' PopulatelvInstalledVersions adds items, which happens later in the timer tick.
+        ' PopulateInstalledVersions adds items, which happens later in the timer tick.
         ShComboBox.hImageList = ShImageList.GetShImageListHandle(SHGFI_SizeEnum.SHGFI_SMALLICON)
     End Sub
 
     Private Sub InitializeEM()
         em = New EmulatorManager
         installedVersions = em.InstalledPrograms
-        PopulatelvInstalledVersions()
+        PopulateInstalledVersions()
     End Sub
 
     Private Sub InitializeUI()
@@ -173,7 +173,7 @@ Public Class EmulatorManagerUI
     End Sub
 
     'Event handlers
-    Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub EmulatorManagerUI_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         updatingUI = True
 
         ' The form and splash paint first. The slow emulator scan waits for the timer tick.
@@ -187,11 +187,11 @@ Public Class EmulatorManagerUI
         timerLoadDelay.Start()
     End Sub
 
-    Private Sub Form1_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub EmulatorManagerUI_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         DeleteTempFolder()
     End Sub
 
-    Private Sub Form1_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+    Private Sub EmulatorManagerUI_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         If WindowState = FormWindowState.Maximized Then
             ' A maximized window cannot be resized, so the grip is hidden.
             sbBottom.SizingGrip = False
@@ -212,12 +212,12 @@ Public Class EmulatorManagerUI
         listview.DoDragDrop(e.Item, DragDropEffects.Copy)
     End Sub
 
-    Private Sub FileExplorer1_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles FileExplorer1.FileExplorerDragEnter
+    Private Sub FileExplorer1_FileExplorerDragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles FileExplorer1.FileExplorerDragEnter
         ' The explorer refuses every drop, so project items can only be removed through the bin.
         e.Effect = DragDropEffects.None
     End Sub
 
-    Private Sub PictureBox1_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles pbRecycle.DragEnter
+    Private Sub pbRecycle_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles pbRecycle.DragEnter
         'Accept only listviewitems
         If e.Data.GetDataPresent("System.Windows.Forms.ListViewItem", False) = True Then
             e.Effect = DragDropEffects.Move
@@ -226,7 +226,7 @@ Public Class EmulatorManagerUI
         End If
     End Sub
 
-    Private Sub PictureBox1_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles pbRecycle.DragDrop
+    Private Sub pbRecycle_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles pbRecycle.DragDrop
         If e.Data.GetDataPresent("System.Windows.Forms.ListViewItem", False) = True Then
             ' Removes whatever is selected in both project lists, not only the dragged item.
             RemoveItems()
@@ -290,12 +290,11 @@ Public Class EmulatorManagerUI
     End Sub
 
     Private Sub cbAutoSelect_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbAutoSelect.CheckedChanged
-        Dim AutoSelectHardCodedToTrue As Boolean = True
         shcbInstalledVersions.Visible = Not cbAutoSelect.Checked
         autoSelectVersion = cbAutoSelect.Checked
 
         'Only try to select a version if autoselectVersion is true
-        If cbAutoSelect.Checked = AutoSelectHardCodedToTrue And installedVersions.Count > 0 And sysFileData.Valid Then
+        If cbAutoSelect.Checked And installedVersions.Count > 0 And sysFileData.Valid Then
             If autoTargetIndex = -1 Then
                 If showResults Then
                     MsgBox("A compatible version of " & sysFileData.SoftwareName & " could not be found." & vbNewLine & vbNewLine & _
@@ -398,7 +397,7 @@ Public Class EmulatorManagerUI
     End Sub
 
     'Methods
-    Private Function PopulatelvInstalledVersions()
+    Private Function PopulateInstalledVersions()
         Dim target As EmulatorManagerTarget
         For Each target In installedVersions
             ' Items are added in installedVersions order; that keeps combo indexes equal to list
@@ -427,7 +426,7 @@ Public Class EmulatorManagerUI
         'Create full software version name
         Dim softwareBuildPMajor, softwareBuildPMinor, softwareBuildBuildNum As String
         Dim firmwareBuildPMajor, firmwareBuildPMinor, firmwareBuildBuildNum As String
-        Dim threeSets() As String
+        Dim nameParts() As String
 
         'Set full names
         With sysData
@@ -438,9 +437,9 @@ Public Class EmulatorManagerUI
             If softwareBuildPMajor.Length = 0 Then softwareBuildPMajor = "0"
             If softwareBuildPMinor.Length = 0 Then softwareBuildPMinor = "0"
             If softwareBuildBuildNum.Length = 0 Then softwareBuildBuildNum = "0"
-            threeSets = New String() {.SoftwareName, " ", softwareBuildPMajor, ".", softwareBuildPMinor, _
+            nameParts = New String() {.SoftwareName, " ", softwareBuildPMajor, ".", softwareBuildPMinor, _
                                     ".", softwareBuildBuildNum}
-            .FullSoftwareVersionName = String.Concat(threeSets)
+            .FullSoftwareVersionName = String.Concat(nameParts)
 
             firmwareBuildPMajor = fv.Substring(0, 2).TrimStart("0"c)
             firmwareBuildPMinor = fv.Substring(2, 2).TrimStart("0"c)
@@ -448,9 +447,9 @@ Public Class EmulatorManagerUI
             If firmwareBuildPMajor.Length = 0 Then firmwareBuildPMajor = "0"
             If firmwareBuildPMinor.Length = 0 Then firmwareBuildPMinor = "0"
             If firmwareBuildBuildNum.Length = 0 Then firmwareBuildBuildNum = "0"
-            threeSets = New String() {.SoftwareName, " ", firmwareBuildPMajor, ".", firmwareBuildPMinor, _
+            nameParts = New String() {.SoftwareName, " ", firmwareBuildPMajor, ".", firmwareBuildPMinor, _
                                     ".", firmwareBuildBuildNum}
-            .FullFirmwareVersionName = String.Concat(threeSets)
+            .FullFirmwareVersionName = String.Concat(nameParts)
 
         End With
         Return sysData
@@ -469,17 +468,17 @@ Public Class EmulatorManagerUI
             If showResults AndAlso excludedFiles.Count > 0 Then
                 ' For example, two rejected files give "2 files were excluded.", the two paths,
                 ' then the list of causes.
-                Dim tmp As String = excludedFiles.Count.ToString & " files were excluded." + vbNewLine + vbNewLine
+                Dim message As String = excludedFiles.Count.ToString & " files were excluded." + vbNewLine + vbNewLine
                 Dim excludedFile As String
                 For Each excludedFile In excludedFiles
-                    tmp += excludedFile & vbNewLine
+                    message += excludedFile & vbNewLine
                 Next excludedFile
-                tmp += _
+                message += _
                     vbNewLine & "Causes:" & vbNewLine & _
                     "-Multiple system files cannot be added." & vbNewLine & _
                     "-File type not supported." & vbNewLine & _
                     "-Error reading file, it may be corrupted."
-                MsgBox(tmp, MsgBoxStyle.OkOnly, "Files Excluded")
+                MsgBox(message, MsgBoxStyle.OkOnly, "Files Excluded")
             End If
         End If
     End Function
@@ -534,18 +533,18 @@ Public Class EmulatorManagerUI
             removedImageCount += 1
         Next item
 
-        Dim path As String, alreadyPresent As Boolean
+        Dim path As String, isNew As Boolean
         For Each path In imagePaths
-            ' Despite its name, this stays True only when no strip image has this path; only then
-            ' is a new image appended, so existing images are not reloaded.
-            alreadyPresent = True
+            ' Stays True only when no strip image has this path; only then is a new image
+            ' appended, so existing images are not reloaded.
+            isNew = True
             For Each item In FilmStrip1.Images
                 If item.Tag.Equals(path) Then
-                    alreadyPresent = False
+                    isNew = False
                     Exit For
                 End If
             Next item
-            If alreadyPresent Then
+            If isNew Then
                 item = New FilmStripImage(Image.FromFile(path))
                 item.Tag = path
                 FilmStrip1.Images.Add(item)
@@ -691,7 +690,7 @@ Public Class EmulatorManagerUI
         decompressedFiles.Add(e.Name.Replace(Path.AltDirectorySeparatorChar, Path.DirectorySeparatorChar))
     End Sub
 
-    Private Sub CheckBox1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkFileDoubleClick.CheckedChanged
+    Private Sub chkFileDoubleClick_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkFileDoubleClick.CheckedChanged
         FileExplorer1.LaunchOnItemActivate = chkFileDoubleClick.Checked
     End Sub
 
@@ -705,7 +704,7 @@ Public Class EmulatorManagerUI
         btnStartEmulator.Enabled = True
     End Sub
 
-    Private Sub launcher_StatusUpdated(ByVal sender As EmulatorLauncher, ByVal e As StatusEventArgs) Handles em.LauncherStatusUpdated
+    Private Sub em_LauncherStatusUpdated(ByVal sender As EmulatorLauncher, ByVal e As StatusEventArgs) Handles em.LauncherStatusUpdated
         StatusBarPanel2.Text = e.StatusString
     End Sub
 End Class
