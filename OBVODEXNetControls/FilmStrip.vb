@@ -56,11 +56,11 @@ Public Class FilmStrip
                     ' Saved before CreateFilmBorder overwrites the color with black, and restored
                     ' when the border is turned off. Calls to CreateFilmBorder from OnLayout do
                     ' not save it again.
-                    old_nshc = Me.NonselectedHighlightColor
+                    oldNonselectedHighlightColor = Me.NonselectedHighlightColor
                     CreateFilmBorder()
                 Else
                     Me.StripBackgroundImage = Nothing
-                    Me.NonselectedHighlightColor = old_nshc
+                    Me.NonselectedHighlightColor = oldNonselectedHighlightColor
                 End If
             End If
         End Set
@@ -246,12 +246,12 @@ Public Class FilmStrip
     ''' </summary>
     Protected Overrides Sub OnLayout(ByVal levent As System.Windows.Forms.LayoutEventArgs)
 
-        Dim oldwidth As Integer = Panel1.Height
+        Dim oldHeight As Integer = Panel1.Height
         MyBase.OnLayout(levent)
         ' AutoImageSize is used to shrink and stretch the images to fit
         ' the control. The only change really required here is to change
         ' the Impage width/height ratio
-        If Panel1.Height <> oldwidth Then
+        If Panel1.Height <> oldHeight Then
             If UseFilmBorder Then CreateFilmBorder()
             Dim firstSeperation As Boolean = True
             ' Static, but each image sets it before the next one reads it, and the first image
@@ -282,14 +282,14 @@ Public Class FilmStrip
     End Sub
 
     Friend Sub OnAddImage(ByVal index As Integer)
-        Dim fsTag As FilmStripImage = CType(Images.Item(index), FilmStripImage)
+        Dim fsi As FilmStripImage = CType(Images.Item(index), FilmStripImage)
         Dim seperation As Integer
 
         ' If autosizing, resize the new control to match current images
         If AutoImageSize Then
-            fsTag.AutoSizeImage = True
-            Dim ratio As Single = fsTag.Width / fsTag.Height
-            fsTag.Size = New Size(Panel1.Height * 2 / 3 * ratio, Panel1.Height * 2 / 3)
+            fsi.AutoSizeImage = True
+            Dim ratio As Single = fsi.Width / fsi.Height
+            fsi.Size = New Size(Panel1.Height * 2 / 3 * ratio, Panel1.Height * 2 / 3)
             seperation = GetAutoSeperation()
         Else
             ' Backing field of the auto-property ImageSeperation.
@@ -300,27 +300,27 @@ Public Class FilmStrip
         If Me.Panel1.Controls.Count > 0 Then
             ' Appended to the right of the current last image; the first image is centered in the
             ' panel instead.
-            fsTag.Left = Me.Panel1.Controls(Me.Panel1.Controls.Count - 1).Left + Me.Panel1.Controls(Me.Panel1.Controls.Count - 1).Width + seperation
+            fsi.Left = Me.Panel1.Controls(Me.Panel1.Controls.Count - 1).Left + Me.Panel1.Controls(Me.Panel1.Controls.Count - 1).Width + seperation
         Else
-            fsTag.Left = Panel1.ClientRectangle.Width / 2 - fsTag.Width / 2
+            fsi.Left = Panel1.ClientRectangle.Width / 2 - fsi.Width / 2
         End If
-        fsTag.Top = (Panel1.Height - 2 * StripBorderStyle - fsTag.Height) / 2
-        Panel1.Controls.Add(fsTag)
+        fsi.Top = (Panel1.Height - 2 * StripBorderStyle - fsi.Height) / 2
+        Panel1.Controls.Add(fsi)
 
         ' Adjust scroll bar
         CalculateTrackBarValue()
 
         ' The first image added while nothing is selected becomes the selection.
         If selectedControl Is Nothing Then
-            selectedControl = fsTag
-            fsTag.BackColor = Me.SelectedHighlightColor
+            selectedControl = fsi
+            fsi.BackColor = Me.SelectedHighlightColor
         Else
-            fsTag.BackColor = Me.NonselectedHighlightColor
+            fsi.BackColor = Me.NonselectedHighlightColor
         End If
 
         ' Add events for image
-        AddHandler fsTag.Click, New EventHandler(AddressOf OnImageClicked)
-        AddHandler fsTag.DoubleClick, New EventHandler(AddressOf OnImageDoubleClicked)
+        AddHandler fsi.Click, New EventHandler(AddressOf OnImageClicked)
+        AddHandler fsi.DoubleClick, New EventHandler(AddressOf OnImageDoubleClicked)
 
         ' Throw event
         Dim evnt As New FilmStripEventArgs(index)
@@ -415,7 +415,7 @@ Public Class FilmStrip
         End While
     End Sub
 
-    Private old_nshc As System.Drawing.Color
+    Private oldNonselectedHighlightColor As System.Drawing.Color
 
     ''' <summary>
     ''' Scales the sprocket bitmap to the panel's inner height, keeping its aspect ratio, and uses
@@ -426,18 +426,18 @@ Public Class FilmStrip
         ' A collapsed panel leaves no height to scale to.
         If thumbnailHeight > 0 Then
             'deal with aliasing...
-            Dim cbThumb As Bitmap
+            Dim thumb As Bitmap
             ' GetThumbnailImage needs this delegate; ThumbnailCallback returns False, so it never
             ' aborts.
             Dim myCallback As New System.Drawing.Image.GetThumbnailImageAbort(AddressOf ThumbnailCallback)
             Dim ratio As Single = thumbnailHeight / sprocket.Height
-            cbThumb = Me.sprocket.GetThumbnailImage(Math.Ceiling(Me.sprocket.Width * ratio), thumbnailHeight, myCallback, IntPtr.Zero)
+            thumb = Me.sprocket.GetThumbnailImage(Math.Ceiling(Me.sprocket.Width * ratio), thumbnailHeight, myCallback, IntPtr.Zero)
 
             Me.NonselectedHighlightColor = Color.Black
 
             ' The border made for the previous size is released once the new one is shown.
             Dim oldBorder As Image = Me.StripBackgroundImage
-            Me.StripBackgroundImage = cbThumb
+            Me.StripBackgroundImage = thumb
             If oldBorder IsNot Nothing Then oldBorder.Dispose()
         End If
     End Sub
