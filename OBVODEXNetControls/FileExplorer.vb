@@ -208,7 +208,7 @@ Public Class FileExplorer
         ' Split filter string by '|' character
         ' Create new FileType objects
         FileTypes.Clear()
-        Dim fileTypeList() As String = fileTypeFilter.Split(CType("|", Char))
+        Dim fileTypeList() As String = fileTypeFilter.Split("|"c)
         Dim x As Integer
         ' The filter must hold an even number of '|'-separated parts, each description followed by
         ' its extensions. With the default value's 4 parts, 4 / 2 - 1 = 1, so x runs 0 to 1 and
@@ -216,7 +216,7 @@ Public Class FileExplorer
         For x = 0 To CInt(fileTypeList.Length / 2 - 1)
             ' Extensions are split on ';' without trimming. "*.bmp;*.jpg" gives {"*.bmp",
             ' "*.jpg"}, but "*.bmp; *.jpg" keeps the leading space in " *.jpg".
-            FileTypes.Add(New FileType(fileTypeList(2 * x), fileTypeList(2 * x + 1).Split(CType(";", Char))))
+            FileTypes.Add(New FileType(fileTypeList(2 * x), fileTypeList(2 * x + 1).Split(";"c)))
         Next
 
         ' Add FileTypes to cbFileTypes comboBox
@@ -338,7 +338,7 @@ Public Class FileExplorer
         ViewChanged(sender, args)
     End Sub
 
-    Private Sub cbFileTypes_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbFileTypes.SelectionChangeCommitted
+    Private Sub cbFileTypes_SelectionChangeCommitted(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbFileTypes.SelectionChangeCommitted
         Me.CurrentFileTypeIndex = Me.cbFileTypes.SelectedIndex
     End Sub
 
