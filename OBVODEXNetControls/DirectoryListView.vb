@@ -210,11 +210,11 @@ Public Class DirectoryListView
       ' Captured before SetDirectory overwrites _currentDirectory. Only the directory being
       ' left is pushed, only when the move succeeds, and never on the first navigation, when
       ' the previous value is empty.
-      Dim temp As String = CurrentDirectory
+      Dim previousDirectory As String = CurrentDirectory
       If SetDirectory(path) Then
          OnDirectoryChanged()
-         If Not temp Is Nothing And Not String.Compare(temp, String.Empty) = 0 Then
-            _history.AddItem(temp)
+         If Not previousDirectory Is Nothing And Not String.Compare(previousDirectory, String.Empty) = 0 Then
+            _history.AddItem(previousDirectory)
             OnHistoryChanged()
          End If
       End If
@@ -452,7 +452,7 @@ Public Class DirectoryListView
    Private Sub AddDrives()
       Dim fso As FileSystemObject = New FileSystemObjectClass
       Dim currentDrive As Drive
-      Dim name As String
+      Dim drivePath As String
       Dim driveType As String
 
       Me.BeginUpdate()
@@ -464,7 +464,7 @@ Public Class DirectoryListView
          Dim freeSpace As Double = 0
          Dim availableSpace As Double = 0
          ' Drive.Path is like "C:", so FullPath becomes "C:\".
-         name = currentDrive.Path & "\"
+         drivePath = currentDrive.Path & "\"
          driveType = currentDrive.DriveType.ToString
 
          ' A drive that is not ready, such as an empty disc drive, is listed with a blank name
@@ -481,10 +481,10 @@ Public Class DirectoryListView
 
          ' OnItemActivate parses the root back out of this "Name  (X:\)" text, so the two must
          ' stay in step.
-         Dim li As New DirectoryListViewItem(strName & "  (" & name & ")")
-         li.FullPath = name
+         Dim li As New DirectoryListViewItem(strName & "  (" & drivePath & ")")
+         li.FullPath = drivePath
          li.ItemType = DirectoryListViewItem.FSOType.Drive
-         li.ImageIndex = ShImageList.GetShIconIndex(name)
+         li.ImageIndex = ShImageList.GetShIconIndex(drivePath)
          li.Tag = "drive"
          li.SubItems.Add(driveType)
          ' Shows sizes in units of 1024^3 bytes with one decimal, so 1,610,612,736 bytes shows

@@ -43,28 +43,28 @@ Public Class ShComboBox
         e.DrawBackground()
         e.DrawFocusRectangle()
 
-        Dim SH As ShComboBoxItem = New ShComboBoxItem
+        Dim item As ShComboBoxItem
         Dim sz As New Size(0, 0)
         Dim textBrush As New SolidBrush(e.ForeColor)
         itembounds = New Rectangle(0, 0, 0, 0)
 
         Try
-            SH = DirectCast(Items(e.Index), ShComboBoxItem)
-            iconleft = SH.Offset
-            ico = GetIcon(_himl, SH.ImageIndex)
+            item = DirectCast(Items(e.Index), ShComboBoxItem)
+            iconleft = item.Offset
+            ico = GetIcon(_himl, item.ImageIndex)
             If ico IsNot Nothing Then sz = ico.Size
             itembounds = e.Bounds
             g = e.Graphics
-            If Not SH.ImageIndex = -1 Then
+            If Not item.ImageIndex = -1 Then
                 g.DrawIcon(ico, itembounds.Left + iconleft, itembounds.Top)
                 ' Text starts after the icon, e.g. Offset 10 and a 16-pixel icon put it at
                 ' Left + 26.
-                g.DrawString(SH.Text, e.Font, textBrush, CSng(itembounds.Left + sz.Width + iconleft), CSng(itembounds.Top))
+                g.DrawString(item.Text, e.Font, textBrush, CSng(itembounds.Left + sz.Width + iconleft), CSng(itembounds.Top))
                 ' Releases the handle from ImageList_GetIcon, which Icon.FromHandle does not
                 ' take ownership of.
                 DestroyIcon(ico.Handle)
             Else
-                e.Graphics.DrawString(SH.Text, e.Font, textBrush, CSng(itembounds.Left + iconleft), CSng(itembounds.Top))
+                e.Graphics.DrawString(item.Text, e.Font, textBrush, CSng(itembounds.Left + iconleft), CSng(itembounds.Top))
             End If
         Catch ex As Exception
             If Not e.Index = -1 Then
@@ -80,11 +80,8 @@ Public Class ShComboBox
     End Sub
 
     Private Shared Function GetIcon(ByVal himl As IntPtr, ByVal Index As Integer) As Icon
-        Dim hicon As IntPtr
         Dim ico As Icon = Nothing
-        hicon = IntPtr.Zero
-
-        hicon = ImageList_GetIcon(himl, Index, 0)
+        Dim hicon As IntPtr = ImageList_GetIcon(himl, Index, 0)
 
         If hicon <> IntPtr.Zero Then ico = Icon.FromHandle(hicon)
 
