@@ -14,15 +14,12 @@ Public Class ShImageList
 	Private Const SHGFI_USEFILEATTRIBUTES As Integer = &H10
 	Private Const SHGFI_FILE_ATTRIBUTE_NORMAL As Integer = &H80
 	''' <summary>
-	''' SHGFI_SYSICONINDEX (&amp;H4000) makes SHGetFileInfo return the system image list handle and
+	''' SHGFI_SYSICONINDEX makes SHGetFileInfo return the system image list handle and
 	''' fill iIcon with an index into it, instead of an icon handle.
 	''' </summary>
-	Private Const SHGFI_SYSICONINDEX As Integer = 16384
+	Private Const SHGFI_SYSICONINDEX As Integer = &H4000
 
-	Private Const LVM_FIRST As Integer = 4096
-	''' <summary>
-	''' 4096 + 3 = 4099.
-	''' </summary>
+	Private Const LVM_FIRST As Integer = &H1000
 	Private Const LVM_SETIMAGELIST As Integer = (LVM_FIRST + 3)
 
 	Private Const LVSIL_NORMAL As Integer = 0
@@ -61,11 +58,11 @@ Public Class ShImageList
 	''' </summary>
 	Public Shared Function SetLVImageList(ByVal hListView As IntPtr, ByVal size As SHGFI_SizeEnum) As Boolean
 		If _initialized Then
-			Dim target As Int32 = 0
+			' The large list goes in as LVSIL_NORMAL.
+			Dim target As Int32 = LVSIL_NORMAL
 			Dim hSource As IntPtr = hImgListLarge
 			If size = SHGFI_SizeEnum.SHGFI_SMALLICON Then
-				' 1 is LVSIL_SMALL. The default 0 is LVSIL_NORMAL, used for the large list.
-				target = 1
+				target = LVSIL_SMALL
 				hSource = hImgListSmall
 			End If
 			' Set image list in the listview control.
