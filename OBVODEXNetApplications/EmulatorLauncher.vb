@@ -706,9 +706,8 @@ Public Class EmulatorLauncher
 
         ' If the wParam or lParam is EMP_SYSTEM_PORT, return the port number
         ' If the wParam is EMP_CLOSEDOWN, return the reference object
-        Dim message As Integer = EMP_SYSTEM_PORT
         Dim returnValue As Long
-        SendMessageTimeout(hwnd, WM_EMULATOR_MESSAGE, message, EMP_SYSTEM_PORT, SMTO_ABORTIFHUNG, 5000, returnValue)
+        SendMessageTimeout(hwnd, WM_EMULATOR_MESSAGE, EMP_SYSTEM_PORT, EMP_SYSTEM_PORT, SMTO_ABORTIFHUNG, 5000, returnValue)
 
         Return returnValue
 

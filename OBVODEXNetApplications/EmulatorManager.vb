@@ -178,8 +178,7 @@ Public Class EmulatorManager
                 ' The emulator starts on the first stored product, or on "-1" when the system
                 ' file had no complete product section.
                 If Not systemFileData.Products Is Nothing AndAlso systemFileData.Products.Count > 0 Then
-                    Dim prodInUse As New ProductData
-                    prodInUse = CType(systemFileData.Products.Item(0), ProductData)
+                    Dim prodInUse As ProductData = CType(systemFileData.Products.Item(0), ProductData)
                     launcher.StartupProductID = prodInUse.ProductID
                 Else
                     launcher.StartupProductID = "-1"

@@ -48,8 +48,6 @@ Partial Public Class WaitDialog
     Private Sub WaitDialog_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Unlike the constructors, this reads from this assembly, whoever created the dialog.
         Dim thisAssembly As Assembly = System.Reflection.Assembly.GetExecutingAssembly()
-        Dim thisicon As System.IO.Stream = thisAssembly.GetManifestResourceStream("OBVODEX.Net.Applications.icon.ico")
-        Dim formIcon As New System.Drawing.Icon(thisicon)
-        Me.Icon = formIcon
+        Me.Icon = New System.Drawing.Icon(thisAssembly.GetManifestResourceStream("OBVODEX.Net.Applications.icon.ico"))
     End Sub
 End Class
